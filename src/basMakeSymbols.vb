@@ -441,7 +441,7 @@ Friend Module basMakeSymbols
         pTxtSym = New TextSymbol
         With pTxtSym
             .Color = RandomColor()
-            .Font = ESRI.ArcGIS.ADF.COMSupport.OLE.GetIFontDispFromFont(New Font("Arial", 12))
+            .Font = ESRI.ArcGIS.ADF.COMSupport.OLE.GetIFontDispFromFont(New System.Drawing.Font("Arial", 12))
             .Size = m_dSize
             ' The text is the clock time when the symbol is created, so each new text symbol shows
             ' a different string.
@@ -500,7 +500,7 @@ Friend Module basMakeSymbols
     '/Font for the character placing markers, as in a  figure
     Public Function MakeStdFont(Optional ByVal sName As String = "ESRI Default Marker") As IFontDisp
 
-        MakeStdFont = ESRI.ArcGIS.ADF.COMSupport.OLE.GetIFontDispFromFont(New Font("ESRI Default Marker", 12))
+        MakeStdFont = ESRI.ArcGIS.ADF.COMSupport.OLE.GetIFontDispFromFont(New System.Drawing.Font("ESRI Default Marker", 12))
     End Function
     '/Marker symbol array: a collection of markers that together  make up one symbol
     'other e.g: of symbol arrays - Pie, Bar, Chart

@@ -285,7 +285,7 @@ ErrorHandler:
         Else
             Select Case Me.TilesMeta2.TilesType
                 Case ("GOOGLE"), ("VIRTUALEARTH"), ("YAHOO")
-                    Me.TilesMeta2.pSR = CreateDefaultSR("")
+                    Me.TilesMeta2.pSR = basGoogle.CreateDefaultSR("")
                 Case ("SCANEX"), ("YANDEX")
                     Me.TilesMeta2.pSR = SetProjectedCoordSystem(Me.TilesMeta2.SRNum)
                 Case Else

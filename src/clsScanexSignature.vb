@@ -150,7 +150,7 @@ Public Class clsScanexMap
     ''' Returns Nothing only when Layers is Nothing. An index past the last layer gives a layer over
     ''' a Nothing node, and all of its properties return an empty string.
     ''' </summary>
-    Public ReadOnly Property Layer(ByVal i As Integer) As clsScanexLayer
+    Default Public ReadOnly Property Layer(ByVal i As Integer) As clsScanexLayer
         Get
             Dim l As New TilesOnLine.clsScanexLayer(Nothing)
             Try

@@ -20,7 +20,7 @@ Partial Friend Class frmTilesOnLine
             If Not aRCTileLayer(i) Is Nothing Then
                 ' The fixed zoom is stored per layer under the level currently shown on the
                 ' slider.
-                aRCTileLayer(i).FixedZoom(SliderZoom.Value * -1) = chkFixedZoom.CheckState
+                aRCTileLayer(i).FixZoom(SliderZoom.Value * -1) = chkFixedZoom.CheckState
             End If
         Next i
 

@@ -281,7 +281,7 @@ L0:
             Exit Sub
         End If
         Dim pExistingRD As IRasterDataset
-        pExistingRD = OpenRasterDataset(Me.s_OutPath, Me.s_OutRaster, True) ' если растр уже есть, то сохраняем его, чтоб добавить к нему новые блоки
+        pExistingRD = basMosaicRaster.OpenRasterDataset(Me.s_OutPath, Me.s_OutRaster, True) ' если растр уже есть, то сохраняем его, чтоб добавить к нему новые блоки
 
         ' Combine on requires an existing raster, and combine off requires that none exists. Only
         ' those two cases go on; the other two are refused here and below.
@@ -500,7 +500,7 @@ L0:
                 ' A tile that fails to open is skipped through L0 instead of aborting the whole
                 ' list.
                 On Error GoTo L0
-                pRDataset = OpenRasterDataset(System.IO.Path.GetDirectoryName(rasterName), System.IO.Path.GetFileName(rasterName), True)
+                pRDataset = basMosaicRaster.OpenRasterDataset(System.IO.Path.GetDirectoryName(rasterName), System.IO.Path.GetFileName(rasterName), True)
 
 
                 On Error GoTo L1

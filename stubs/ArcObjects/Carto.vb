@@ -1,0 +1,264 @@
+' Stand-in for ESRI.ArcGIS.Carto: declares the types and members that TilesOnLine uses.
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.SystemUI
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.CatalogUI
+
+Namespace ESRI.ArcGIS.Carto
+
+    Public Enum esriViewDrawPhase
+        esriViewGeography
+        esriViewForeground
+    End Enum
+
+    Public Enum esriRasterStretchTypesEnum
+        esriRasterStretch_NONE
+    End Enum
+
+    Public Interface IActiveView
+        Sub Refresh()
+        Sub PartialRefresh(phase As esriViewDrawPhase, data As Object, envelope As IEnvelope)
+        Property Extent As IEnvelope
+        ReadOnly Property ScreenDisplay As IScreenDisplay
+    End Interface
+
+    Public Interface ISelection
+    End Interface
+
+    Public Interface IMap
+        Property MapScale As Double
+        Property SpatialReference As ISpatialReference
+        ReadOnly Property LayerCount As Integer
+        ReadOnly Property Layer(Index As Integer) As ILayer
+        ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer
+        Sub AddLayer(Layer As ILayer)
+        Sub AddLayers(Layers As IEnumLayer, autoArrange As Boolean)
+        Property FeatureSelection As ISelection
+    End Interface
+
+    Public Class Map
+        Implements IMap
+        Public Property MapScale As Double Implements IMap.MapScale
+        Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
+        Public Property LayerCount As Integer Implements IMap.LayerCount
+        Public ReadOnly Property Layer(Index As Integer) As ILayer Implements IMap.Layer
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+        Public ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer Implements IMap.Layers
+            Get
+                Throw New NotImplementedException()
+            End Get
+        End Property
+        Public Sub AddLayer(Layer As ILayer) Implements IMap.AddLayer
+            Throw New NotImplementedException()
+        End Sub
+        Public Sub AddLayers(Layers As IEnumLayer, autoArrange As Boolean) Implements IMap.AddLayers
+            Throw New NotImplementedException()
+        End Sub
+        Public Property FeatureSelection As ISelection Implements IMap.FeatureSelection
+    End Class
+
+    Public Interface ILayer
+        Property Name As String
+        Property Visible As Boolean
+        ReadOnly Property Valid As Boolean
+        Sub Draw(DrawPhase As esriDrawPhase, Display As IDisplay, TrackCancel As ITrackCancel)
+        WriteOnly Property SpatialReference As ISpatialReference
+    End Interface
+
+    Public Interface IEnumLayer
+        Function [Next]() As ILayer
+        Sub Reset()
+    End Interface
+
+    Public Interface IRasterCatalogLayer
+        Inherits ILayer
+        ReadOnly Property CatalogTable As IRasterCatalogTable
+        Sub Create(pCatalog As IRasterCatalogTable)
+    End Interface
+
+    Public Class RasterCatalogLayer
+        Implements IRasterCatalogLayer
+        Public Property CatalogTable As IRasterCatalogTable Implements IRasterCatalogLayer.CatalogTable
+        Public Sub Create(pCatalog As IRasterCatalogTable) Implements IRasterCatalogLayer.Create
+            Throw New NotImplementedException()
+        End Sub
+        Public Property Name As String Implements ILayer.Name
+        Public Property Visible As Boolean Implements ILayer.Visible
+        Public Property Valid As Boolean Implements ILayer.Valid
+        Public Sub Draw(DrawPhase As esriDrawPhase, Display As IDisplay, TrackCancel As ITrackCancel) Implements ILayer.Draw
+            Throw New NotImplementedException()
+        End Sub
+        Public Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
+    End Class
+
+    Public Interface IRasterCatalogTable
+        Property Table As ITable
+        Sub Update()
+    End Interface
+
+    Public Class RasterCatalogTable
+        Implements IRasterCatalogTable
+        Public Property Table As ITable Implements IRasterCatalogTable.Table
+        Public Sub Update() Implements IRasterCatalogTable.Update
+            Throw New NotImplementedException()
+        End Sub
+    End Class
+
+    Public Class RasterCatalogTableClass
+        Inherits RasterCatalogTable
+    End Class
+
+    Public Interface IRasterCatalogDisplayProps
+        Property DrawRastersOnly As Boolean
+        Property ResamplingType As rstResamplingTypes
+    End Interface
+
+    Public Interface IRasterLayer
+        Inherits ILayer
+        ReadOnly Property Raster As IRaster
+        Sub CreateFromRaster(Raster As IRaster)
+        Property Renderer As IRasterRenderer
+    End Interface
+
+    Public Class RasterLayer
+        Implements IRasterLayer
+        Public Property Raster As IRaster Implements IRasterLayer.Raster
+        Public Sub CreateFromRaster(Raster As IRaster) Implements IRasterLayer.CreateFromRaster
+            Throw New NotImplementedException()
+        End Sub
+        Public Property Renderer As IRasterRenderer Implements IRasterLayer.Renderer
+        Public Property Name As String Implements ILayer.Name
+        Public Property Visible As Boolean Implements ILayer.Visible
+        Public Property Valid As Boolean Implements ILayer.Valid
+        Public Sub Draw(DrawPhase As esriDrawPhase, Display As IDisplay, TrackCancel As ITrackCancel) Implements ILayer.Draw
+            Throw New NotImplementedException()
+        End Sub
+        Public Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
+    End Class
+
+    Public Interface IFeatureLayer
+        Inherits ILayer
+        Property FeatureClass As IFeatureClass
+    End Interface
+
+    Public Interface ITinLayer
+        Inherits ILayer
+        Property Dataset As ITin
+    End Interface
+
+    Public Interface IPageLayout
+    End Interface
+
+    Public Interface IRasterRenderer
+    End Interface
+
+    Public Interface IRasterRGBRenderer
+    End Interface
+
+    Public Interface IRasterStretch2
+        Property StretchType As esriRasterStretchTypesEnum
+    End Interface
+
+    Public Interface IGraphicsContainerSelect
+        ReadOnly Property ElementSelectionCount As Integer
+        ReadOnly Property SelectedElements As IEnumElement
+    End Interface
+
+    Public Interface IEnumElement
+        Function [Next]() As IElement
+        Sub Reset()
+    End Interface
+
+    Public Interface IElement
+        Property Geometry As IGeometry
+    End Interface
+
+    Public Interface IChartSymbol
+        Property MaxValue As Double
+        Property Value(Index As Integer) As Double
+    End Interface
+
+    Public Interface I3DChartSymbol
+        Property Display3D As Boolean
+        Property Thickness As Double
+        Property Tilt As Double
+    End Interface
+
+    Public Interface IPieChartSymbol
+        Property Clockwise As Boolean
+    End Interface
+
+    Public Class PieChartSymbol
+        Implements IPieChartSymbol
+        Public Property Clockwise As Boolean Implements IPieChartSymbol.Clockwise
+    End Class
+
+    Public Interface IBarChartSymbol
+        Property ShowAxes As Boolean
+        Property Spacing As Double
+        Property VerticalBars As Boolean
+        Property Width As Double
+    End Interface
+
+    Public Class BarChartSymbol
+        Implements IBarChartSymbol
+        Public Property ShowAxes As Boolean Implements IBarChartSymbol.ShowAxes
+        Public Property Spacing As Double Implements IBarChartSymbol.Spacing
+        Public Property VerticalBars As Boolean Implements IBarChartSymbol.VerticalBars
+        Public Property Width As Double Implements IBarChartSymbol.Width
+    End Class
+
+    Public Interface IStackedChartSymbol
+        Property Fixed As Boolean
+        Property UseOutline As Boolean
+        Property VerticalBar As Boolean
+        Property Width As Double
+    End Interface
+
+    Public Class StackedChartSymbol
+        Implements IStackedChartSymbol
+        Public Property Fixed As Boolean Implements IStackedChartSymbol.Fixed
+        Public Property UseOutline As Boolean Implements IStackedChartSymbol.UseOutline
+        Public Property VerticalBar As Boolean Implements IStackedChartSymbol.VerticalBar
+        Public Property Width As Double Implements IStackedChartSymbol.Width
+    End Class
+
+    Public Interface IDotDensityFillSymbol
+        Inherits IFillSymbol
+        Property BackgroundColor As IColor
+        Property DotCount(Index As Integer) As Integer
+        Property DotSize As Double
+        Property DotSpacing As Double
+        Property FixedPlacement As Boolean
+    End Interface
+
+    Public Class DotDensityFillSymbol
+        Implements IDotDensityFillSymbol
+        Public Property BackgroundColor As IColor Implements IDotDensityFillSymbol.BackgroundColor
+        Public Property DotCount(Index As Integer) As Integer Implements IDotDensityFillSymbol.DotCount
+            Get
+                Throw New NotImplementedException()
+            End Get
+            Set(value As Integer)
+                Throw New NotImplementedException()
+            End Set
+        End Property
+        Public Property DotSize As Double Implements IDotDensityFillSymbol.DotSize
+        Public Property DotSpacing As Double Implements IDotDensityFillSymbol.DotSpacing
+        Public Property FixedPlacement As Boolean Implements IDotDensityFillSymbol.FixedPlacement
+        Public Property Color As IColor Implements IFillSymbol.Color
+        Public Property Outline As ILineSymbol Implements IFillSymbol.Outline
+    End Class
+
+End Namespace

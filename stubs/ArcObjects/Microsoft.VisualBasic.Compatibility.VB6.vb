@@ -1,0 +1,30 @@
+' Stand-in for Microsoft.VisualBasic.Compatibility.VB6: declares the types and members that TilesOnLine uses.
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.SystemUI
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.CatalogUI
+
+Namespace Microsoft.VisualBasic.Compatibility.VB6
+
+    Public Module Support
+        Public Function Format(Expression As Object, Optional Style As String = "") As String
+            Throw New NotImplementedException()
+        End Function
+        Public Sub SetItemData(c As System.Windows.Forms.Control, Index As Integer, ItemData As Integer)
+            Throw New NotImplementedException()
+        End Sub
+        Public Function GetItemData(c As System.Windows.Forms.Control, Index As Integer) As Integer
+            Throw New NotImplementedException()
+        End Function
+    End Module
+
+End Namespace

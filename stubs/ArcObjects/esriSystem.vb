@@ -1,0 +1,101 @@
+' Stand-in for ESRI.ArcGIS.esriSystem: declares the types and members that TilesOnLine uses.
+Imports ESRI.ArcGIS.SystemUI
+Imports ESRI.ArcGIS.Framework
+Imports ESRI.ArcGIS.ArcMapUI
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.Display
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.DataSourcesRaster
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.Catalog
+Imports ESRI.ArcGIS.CatalogUI
+
+Namespace ESRI.ArcGIS.esriSystem
+
+    Public Structure tagRECT
+        Public left As Integer
+        Public top As Integer
+        Public right As Integer
+        Public bottom As Integer
+    End Structure
+
+    Public Enum esriDrawPhase
+        esriDPGeography
+    End Enum
+
+    Public Interface IUID
+        Property Value As Object
+    End Interface
+
+    Public Class UID
+        Implements IUID
+        Public Property Value As Object Implements IUID.Value
+    End Class
+
+    Public Interface IClone
+        Function Clone() As IClone
+        Function IsEqual(other As IClone) As Boolean
+    End Interface
+
+    Public Interface IName
+        Function Open() As Object
+    End Interface
+
+    Public Interface ISet
+        Sub Add(unk As Object)
+        Function [Next]() As Object
+        Sub Reset()
+    End Interface
+
+    Public Class SetClass
+    End Class
+
+    Public Interface IArray
+        Sub Add(unk As Object)
+    End Interface
+
+    Public Class Array
+        Implements IArray
+        Public Sub Add(unk As Object) Implements IArray.Add
+            Throw New NotImplementedException()
+        End Sub
+    End Class
+
+    Public Interface IPropertySet
+        Sub SetProperty(Name As String, Value As Object)
+    End Interface
+
+    Public Class PropertySet
+        Implements IPropertySet
+        Public Sub SetProperty(Name As String, Value As Object) Implements IPropertySet.SetProperty
+            Throw New NotImplementedException()
+        End Sub
+    End Class
+
+    Public Interface ILongArray
+        Sub Add(Element As Integer)
+    End Interface
+
+    Public Class LongArray
+        Implements ILongArray
+        Public Sub Add(Element As Integer) Implements ILongArray.Add
+            Throw New NotImplementedException()
+        End Sub
+    End Class
+
+    Public Interface IStepProgressor
+        Property Position As Integer
+        Sub Hide()
+    End Interface
+
+    Public Interface IStatisticsResults
+        ReadOnly Property Minimum As Double
+        ReadOnly Property Maximum As Double
+    End Interface
+
+    Public Interface ITrackCancel
+    End Interface
+
+End Namespace
