@@ -364,7 +364,7 @@ ERR_PROC:
 
     End Sub
 
-    Private Sub pAVEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase)
+    Private Sub pAVEvents_AfterDraw(ByVal Display As IDisplay, ByVal phase As esriViewDrawPhase) Handles pAVEvents.AfterDraw
         On Error GoTo ERR_PROC
 
         ' The watermark is drawn on every foreground pass, laid along the diagonal of the current
@@ -483,7 +483,7 @@ ERR_PROC:
         Call GeneralError(c_sModuleFileName, "EnvelopeToPolyline ", Err.GetException, Err.GetException.StackTrace)
     End Function
 
-    Private Sub pAVEvents_ItemDeleted(ByVal Item As Object)
+    Private Sub pAVEvents_ItemDeleted(ByVal Item As Object) Handles pAVEvents.ItemDeleted
         On Error GoTo ERR_PROC
 
         '---------------------------------------

@@ -1,18 +1,20 @@
-' Stand-in for ESRI.ArcGIS.ADF.CATIDs: declares the types and members that TilesOnLine uses.
-Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
-Imports ESRI.ArcGIS.Geometry
-Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
+' Stand-in for ESRI.ArcGIS.ADF.CATIDs: the component category in which ArcMap looks for its commands.
+' Register puts a COM class's key into the category, Unregister takes it out.
+Imports Microsoft.Win32
 
 Namespace ESRI.ArcGIS.ADF.CATIDs
+
+    Public NotInheritable Class MxCommands
+        Private Const CategoryKey As String = "\Implemented Categories\ESRI Mx Commands"
+
+        Public Shared Sub Register(regKey As String)
+            Registry.SetValue(regKey & CategoryKey, "", "")
+        End Sub
+
+        Public Shared Sub Unregister(regKey As String)
+            Dim sub1 As String = regKey.Substring(regKey.IndexOf("\") + 1) & CategoryKey
+            Registry.ClassesRoot.DeleteSubKey(sub1, False)
+        End Sub
+    End Class
 
 End Namespace

@@ -44,30 +44,6 @@ Namespace ESRI.ArcGIS.Carto
         Property FeatureSelection As ISelection
     End Interface
 
-    Public Class Map
-        Implements IMap
-        Public Property MapScale As Double Implements IMap.MapScale
-        Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
-        Public Property LayerCount As Integer Implements IMap.LayerCount
-        Public ReadOnly Property Layer(Index As Integer) As ILayer Implements IMap.Layer
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer Implements IMap.Layers
-            Get
-                Throw New NotImplementedException()
-            End Get
-        End Property
-        Public Sub AddLayer(Layer As ILayer) Implements IMap.AddLayer
-            Throw New NotImplementedException()
-        End Sub
-        Public Sub AddLayers(Layers As IEnumLayer, autoArrange As Boolean) Implements IMap.AddLayers
-            Throw New NotImplementedException()
-        End Sub
-        Public Property FeatureSelection As ISelection Implements IMap.FeatureSelection
-    End Class
-
     Public Interface ILayer
         Property Name As String
         Property Visible As Boolean

@@ -79,25 +79,37 @@ Namespace ESRI.ArcGIS.Display
         Sub Validate(bValue As Boolean)
     End Interface
 
+    ''' <summary>The map's display: its drawing calls draw nothing; the last text drawn is kept.</summary>
     Public Class ScreenDisplay
-        Implements IScreenDisplay
+        Implements IScreenDisplay2
+        Public ReadOnly Transformation As New DisplayTransformation
+        Public Property LastText As String
         Public Property ActiveCache As Short Implements IScreenDisplay.ActiveCache
         Public Property DisplayTransformation As IDisplayTransformation Implements IDisplay.DisplayTransformation
-        Public Property hDC As Integer Implements IDisplay.hDC
+            Get
+                Return Transformation
+            End Get
+            Set(value As IDisplayTransformation)
+                Throw New NotSupportedException("The map's display keeps its transformation.")
+            End Set
+        End Property
+        Public ReadOnly Property hDC As Integer Implements IDisplay.hDC
+            Get
+                Return 0
+            End Get
+        End Property
         Public Sub StartDrawing(hDC As Integer, cacheID As Short) Implements IDisplay.StartDrawing
-            Throw New NotImplementedException()
         End Sub
         Public Sub FinishDrawing() Implements IDisplay.FinishDrawing
-            Throw New NotImplementedException()
         End Sub
         Public Sub SetSymbol(sym As ISymbol) Implements IDisplay.SetSymbol
-            Throw New NotImplementedException()
         End Sub
         Public Sub DrawText(shape As IGeometry, Text As String) Implements IDisplay.DrawText
-            Throw New NotImplementedException()
+            LastText = Text
         End Sub
         Public Sub DrawPolyline(polylineGeometry As IGeometry) Implements IDisplay.DrawPolyline
-            Throw New NotImplementedException()
+        End Sub
+        Public Sub Validate(bValue As Boolean) Implements IScreenDisplay2.Validate
         End Sub
     End Class
 
@@ -110,13 +122,31 @@ Namespace ESRI.ArcGIS.Display
         Event VisibleBoundsUpdated(sender As IDisplayTransformation, sizeChanged As Boolean)
     End Interface
 
+    ''' <summary>The map area's transformation: visible bounds over a device size in pixels.</summary>
     Public Class DisplayTransformation
         Implements IDisplayTransformation, ITransformEvents_Event
-        Public Property VisibleBounds As IEnvelope Implements IDisplayTransformation.VisibleBounds
-        Public Function ToMapPoint(x As Integer, y As Integer) As IPoint Implements IDisplayTransformation.ToMapPoint
-            Throw New NotImplementedException()
-        End Function
+        Public DeviceWidth As Integer
+        Public DeviceHeight As Integer
+        Private m_bounds As IEnvelope
         Public Event VisibleBoundsUpdated(sender As IDisplayTransformation, sizeChanged As Boolean) Implements ITransformEvents_Event.VisibleBoundsUpdated
+
+        Public Property VisibleBounds As IEnvelope Implements IDisplayTransformation.VisibleBounds
+            Get
+                Return m_bounds
+            End Get
+            Set(value As IEnvelope)
+                m_bounds = value
+                RaiseEvent VisibleBoundsUpdated(Me, False)
+            End Set
+        End Property
+
+        ''' <summary>A pixel of the map area (from its top left) in map coordinates.</summary>
+        Public Function ToMapPoint(x As Integer, y As Integer) As IPoint Implements IDisplayTransformation.ToMapPoint
+            Dim pPt As IPoint = New Point
+            pPt.PutCoords(m_bounds.XMin + x * m_bounds.Width / DeviceWidth, m_bounds.YMax - y * m_bounds.Height / DeviceHeight)
+            pPt.SpatialReference = m_bounds.SpatialReference
+            Return pPt
+        End Function
     End Class
 
     Public Interface IColor

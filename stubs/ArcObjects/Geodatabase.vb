@@ -1,4 +1,5 @@
 ' Stand-in for ESRI.ArcGIS.Geodatabase: declares the types and members that TilesOnLine uses.
+' Fields keep what is set on them; the in-memory tables behind these interfaces are in DataSourcesGDB.vb.
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.Framework
@@ -163,16 +164,16 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Class Field
-        Implements IField
-        Public Property Name As String Implements IField.Name
-        Public Property AliasName As String Implements IField.AliasName
-        Public Property Type As esriFieldType Implements IField.Type
-        Public Property Length As Integer Implements IField.Length
-        Public Property IsNullable As Boolean Implements IField.IsNullable
-        Public Property Required As Boolean Implements IField.Required
-        Public Property Precision As Integer Implements IField.Precision
-        Public Property Scale As Integer Implements IField.Scale
-        Public Property GeometryDef As IGeometryDef Implements IField.GeometryDef
+        Implements IField, IFieldEdit
+        Public Property Name As String Implements IField.Name, IFieldEdit.Name
+        Public Property AliasName As String Implements IField.AliasName, IFieldEdit.AliasName
+        Public Property Type As esriFieldType Implements IField.Type, IFieldEdit.Type
+        Public Property Length As Integer Implements IField.Length, IFieldEdit.Length
+        Public Property IsNullable As Boolean Implements IField.IsNullable, IFieldEdit.IsNullable
+        Public Property Required As Boolean Implements IField.Required, IFieldEdit.Required
+        Public Property Precision As Integer Implements IField.Precision, IFieldEdit.Precision
+        Public Property Scale As Integer Implements IField.Scale, IFieldEdit.Scale
+        Public Property GeometryDef As IGeometryDef Implements IField.GeometryDef, IFieldEdit.GeometryDef
     End Class
 
     Public Interface IFields
@@ -189,15 +190,30 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Class Fields
-        Implements IFields
-        Public Property FieldCount As Integer Implements IFields.FieldCount
-        Public ReadOnly Property Field(Index As Integer) As IField Implements IFields.Field
+        Implements IFields, IFieldsEdit
+        Private ReadOnly m_Fields As New List(Of IField)
+        Public Property FieldCount As Integer Implements IFields.FieldCount, IFieldsEdit.FieldCount
             Get
-                Throw New NotImplementedException()
+                Return m_Fields.Count
             End Get
+            Set(value As Integer)
+                Throw New NotImplementedException()
+            End Set
         End Property
+        Public Property Field(Index As Integer) As IField Implements IFields.Field, IFieldsEdit.Field
+            Get
+                Return m_Fields(Index)
+            End Get
+            Set(value As IField)
+                Throw New NotImplementedException()
+            End Set
+        End Property
+        Public Sub AddField(Field As IField) Implements IFieldsEdit.AddField
+            m_Fields.Add(Field)
+        End Sub
+        ' Names are matched ignoring case, as a geodatabase does; -1 when there is no such field.
         Public Function FindField(Name As String) As Integer Implements IFields.FindField
-            Throw New NotImplementedException()
+            Return m_Fields.FindIndex(Function(f) String.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
         End Function
     End Class
 

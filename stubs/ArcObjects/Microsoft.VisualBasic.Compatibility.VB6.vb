@@ -16,8 +16,9 @@ Imports ESRI.ArcGIS.CatalogUI
 Namespace Microsoft.VisualBasic.Compatibility.VB6
 
     Public Module Support
+        ''' <summary>Formats as Visual Basic's Format does (VB6's reading of MM after HH as minutes is not kept).</summary>
         Public Function Format(Expression As Object, Optional Style As String = "") As String
-            Throw New NotImplementedException()
+            Return Strings.Format(Expression, Style)
         End Function
         Public Sub SetItemData(c As System.Windows.Forms.Control, Index As Integer, ItemData As Integer)
             Throw New NotImplementedException()
