@@ -1,9 +1,9 @@
 Public Class SmokeTests
     <Fact>
-    Public Sub FormIsCreated()
-        Dim f As New TilesOnLine.frmTilesOnLine
-        Assert.NotNull(f.cmdStopKachalka.Image)
-        Assert.NotNull(TilesOnLine.My.Resources.Resources.select_by_polygon)
-        f.Dispose()
+    Public Sub DialogsAnswered()
+        Using d As New Dialogs
+            d.Expect("hello", "No")
+            Assert.Equal(MsgBoxResult.No, MsgBox("hello there", MsgBoxStyle.YesNo))
+        End Using
     End Sub
 End Class

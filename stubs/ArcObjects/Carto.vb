@@ -176,7 +176,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class PieChartSymbol
-        Implements IPieChartSymbol
+        Implements IPieChartSymbol, ISymbol
         Public Property Clockwise As Boolean Implements IPieChartSymbol.Clockwise
     End Class
 
@@ -188,7 +188,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class BarChartSymbol
-        Implements IBarChartSymbol
+        Implements IBarChartSymbol, ISymbol
         Public Property ShowAxes As Boolean Implements IBarChartSymbol.ShowAxes
         Public Property Spacing As Double Implements IBarChartSymbol.Spacing
         Public Property VerticalBars As Boolean Implements IBarChartSymbol.VerticalBars
@@ -203,7 +203,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class StackedChartSymbol
-        Implements IStackedChartSymbol
+        Implements IStackedChartSymbol, ISymbol
         Public Property Fixed As Boolean Implements IStackedChartSymbol.Fixed
         Public Property UseOutline As Boolean Implements IStackedChartSymbol.UseOutline
         Public Property VerticalBar As Boolean Implements IStackedChartSymbol.VerticalBar
@@ -220,7 +220,7 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Class DotDensityFillSymbol
-        Implements IDotDensityFillSymbol
+        Implements IDotDensityFillSymbol, ISymbol
         Public Property BackgroundColor As IColor Implements IDotDensityFillSymbol.BackgroundColor
         Public Property DotCount(Index As Integer) As Integer Implements IDotDensityFillSymbol.DotCount
             Get

@@ -178,7 +178,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class TextSymbol
-        Implements ITextSymbol
+        Implements ITextSymbol, ISymbol
         Public Property Color As IColor Implements ITextSymbol.Color
         Public Property Font As stdole.IFontDisp Implements ITextSymbol.Font
         Public Property Size As Double Implements ITextSymbol.Size
@@ -197,7 +197,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class SimpleLineSymbol
-        Implements ISimpleLineSymbol
+        Implements ISimpleLineSymbol, ISymbol
         Public Property Style As esriSimpleLineStyle Implements ISimpleLineSymbol.Style
         Public Property Color As IColor Implements ILineSymbol.Color
         Public Property Width As Double Implements ILineSymbol.Width
@@ -213,7 +213,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class MarkerLineSymbol
-        Implements IMarkerLineSymbol
+        Implements IMarkerLineSymbol, ISymbol
         Public Property MarkerSymbol As IMarkerSymbol Implements IMarkerLineSymbol.MarkerSymbol
         Public Property Color As IColor Implements ILineSymbol.Color
         Public Property Width As Double Implements ILineSymbol.Width
@@ -225,7 +225,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class HashLineSymbol
-        Implements IHashLineSymbol
+        Implements IHashLineSymbol, ISymbol
         Public Property HashSymbol As ILineSymbol Implements IHashLineSymbol.HashSymbol
         Public Property Color As IColor Implements ILineSymbol.Color
         Public Property Width As Double Implements ILineSymbol.Width
@@ -238,7 +238,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class CartographicLineSymbol
-        Implements ICartographicLineSymbol
+        Implements ICartographicLineSymbol, ISymbol
         Public Property Cap As esriLineCapStyle Implements ICartographicLineSymbol.Cap
         Public Property Join As esriLineJoinStyle Implements ICartographicLineSymbol.Join
         Public Property Color As IColor Implements ILineSymbol.Color
@@ -251,7 +251,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class PictureLineSymbol
-        Implements IPictureLineSymbol
+        Implements IPictureLineSymbol, ISymbol
         Public Sub CreateLineSymbolFromFile(Type As esriIPictureType, Filename As String) Implements IPictureLineSymbol.CreateLineSymbolFromFile
             Throw New NotImplementedException()
         End Sub
@@ -265,7 +265,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class MultiLayerLineSymbol
-        Implements IMultiLayerLineSymbol
+        Implements IMultiLayerLineSymbol, ISymbol
         Public Sub AddLayer(Layer As ILineSymbol) Implements IMultiLayerLineSymbol.AddLayer
             Throw New NotImplementedException()
         End Sub
@@ -288,7 +288,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class SimpleMarkerSymbol
-        Implements ISimpleMarkerSymbol
+        Implements ISimpleMarkerSymbol, ISymbol
         Public Property Style As esriSimpleMarkerStyle Implements ISimpleMarkerSymbol.Style
         Public Property Outline As Boolean Implements ISimpleMarkerSymbol.Outline
         Public Property OutlineSize As Double Implements ISimpleMarkerSymbol.OutlineSize
@@ -304,7 +304,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class ArrowMarkerSymbol
-        Implements IArrowMarkerSymbol
+        Implements IArrowMarkerSymbol, ISymbol
         Public Property Style As esriArrowMarkerStyle Implements IArrowMarkerSymbol.Style
         Public Property Color As IColor Implements IMarkerSymbol.Color
         Public Property Size As Double Implements IMarkerSymbol.Size
@@ -318,7 +318,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class CharacterMarkerSymbol
-        Implements ICharacterMarkerSymbol
+        Implements ICharacterMarkerSymbol, ISymbol
         Public Property CharacterIndex As Integer Implements ICharacterMarkerSymbol.CharacterIndex
         Public Property Font As stdole.IFontDisp Implements ICharacterMarkerSymbol.Font
         Public Property Color As IColor Implements IMarkerSymbol.Color
@@ -332,7 +332,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class PictureMarkerSymbol
-        Implements IPictureMarkerSymbol
+        Implements IPictureMarkerSymbol, ISymbol
         Public Sub CreateMarkerSymbolFromFile(Type As esriIPictureType, Filename As String) Implements IPictureMarkerSymbol.CreateMarkerSymbolFromFile
             Throw New NotImplementedException()
         End Sub
@@ -347,7 +347,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class MultiLayerMarkerSymbol
-        Implements IMultiLayerMarkerSymbol
+        Implements IMultiLayerMarkerSymbol, ISymbol
         Public Sub AddLayer(Layer As IMarkerSymbol) Implements IMultiLayerMarkerSymbol.AddLayer
             Throw New NotImplementedException()
         End Sub
@@ -367,7 +367,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class SimpleFillSymbol
-        Implements ISimpleFillSymbol
+        Implements ISimpleFillSymbol, ISymbol
         Public Property Style As esriSimpleFillStyle Implements ISimpleFillSymbol.Style
         Public Property Color As IColor Implements IFillSymbol.Color
         Public Property Outline As ILineSymbol Implements IFillSymbol.Outline
@@ -380,7 +380,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class PictureFillSymbol
-        Implements IPictureFillSymbol
+        Implements IPictureFillSymbol, ISymbol
         Public Sub CreateFillSymbolFromFile(Type As esriIPictureType, Filename As String) Implements IPictureFillSymbol.CreateFillSymbolFromFile
             Throw New NotImplementedException()
         End Sub
@@ -399,7 +399,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class GradientFillSymbol
-        Implements IGradientFillSymbol
+        Implements IGradientFillSymbol, ISymbol
         Public Property ColorRamp As IColorRamp Implements IGradientFillSymbol.ColorRamp
         Public Property GradientAngle As Double Implements IGradientFillSymbol.GradientAngle
         Public Property GradientPercentage As Double Implements IGradientFillSymbol.GradientPercentage
@@ -417,7 +417,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class MarkerFillSymbol
-        Implements IMarkerFillSymbol
+        Implements IMarkerFillSymbol, ISymbol
         Public Property MarkerSymbol As IMarkerSymbol Implements IMarkerFillSymbol.MarkerSymbol
         Public Property GridAngle As Double Implements IMarkerFillSymbol.GridAngle
         Public Property Style As esriMarkerFillStyle Implements IMarkerFillSymbol.Style
@@ -432,7 +432,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class LineFillSymbol
-        Implements ILineFillSymbol
+        Implements ILineFillSymbol, ISymbol
         Public Property Separation As Double Implements ILineFillSymbol.Separation
         Public Property LineSymbol As ILineSymbol Implements ILineFillSymbol.LineSymbol
         Public Property Color As IColor Implements IFillSymbol.Color
@@ -445,7 +445,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class MultiLayerFillSymbol
-        Implements IMultiLayerFillSymbol
+        Implements IMultiLayerFillSymbol, ISymbol
         Public Sub AddLayer(Layer As IFillSymbol) Implements IMultiLayerFillSymbol.AddLayer
             Throw New NotImplementedException()
         End Sub
@@ -458,7 +458,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class ColorSymbol
-        Implements IColorSymbol
+        Implements IColorSymbol, ISymbol
         Public Property Color As IColor Implements IColorSymbol.Color
     End Class
 
@@ -471,7 +471,7 @@ Namespace ESRI.ArcGIS.Display
     End Interface
 
     Public Class ColorRampSymbol
-        Implements IColorRampSymbol
+        Implements IColorRampSymbol, ISymbol
         Public Property ColorRamp As IColorRamp Implements IColorRampSymbol.ColorRamp
         Public Property Invert As Boolean Implements IColorRampSymbol.Invert
     End Class
