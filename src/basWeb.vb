@@ -188,9 +188,9 @@ Module basWeb
                     LayerMetaData.Y = .StartY
                     LayerMetaData.Z = Val(.StartZ)
                     If Len(pScanexMap.mapURlBase) > 0 Then
-                        LayerMetaData.URLBase(0) = pScanexMap.mapURlBase
+                        LayerMetaData.URL(0) = pScanexMap.mapURlBase
                     Else
-                        LayerMetaData.URLBase(0) = "http://"
+                        LayerMetaData.URL(0) = "http://"
                     End If
                 End With
 
@@ -237,7 +237,7 @@ Module basWeb
                         If aMeta2([iN]).URLBaseCount = 0 Then
                             aMeta2([iN]).AddURLBase(pScanexMap.mapURlBase)
                         Else
-                            aMeta2([iN]).URLBase(0) = pScanexMap.mapURlBase
+                            aMeta2([iN]).URL(0) = pScanexMap.mapURlBase
                         End If
                     End If
 

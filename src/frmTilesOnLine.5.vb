@@ -122,6 +122,7 @@ Partial Friend Class frmTilesOnLine
     'проверка актуальности версии Гугл
     On Error GoTo ErrorHandler
     Dim sUpdateGoogleVersion As String = ""
+    sMsg = ""
 
     Dim iGV = New clsGoogleVersion
     If chkProxy.Checked Then
@@ -155,14 +156,13 @@ Partial Friend Class frmTilesOnLine
             End If
           Case "GoogleTerrain".ToUpper
             If Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr) Then
-              md.ParamUpdate("lyrs", "lyrs=", dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr), True)
+              md.ParamUpdate("Lyrs", "lyrs=", dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr), True)
               sUpdateGoogleVersion = sUpdateGoogleVersion & vbNewLine & _
                 "GoogleTerrain = " & dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr)
             End If
         End Select
       Next
-      ' sMsg is a form field and is set only when a version changed. If nothing changed, the
-      ' function returns whatever sMsg held before.
+      ' sMsg is a form field, cleared above, and set only when a version changed.
       If Not sUpdateGoogleVersion = "" Then
         sMsg = "Версии карт Гугл автоматически обновлены для текущей сессии" & vbNewLine & _
         "Пожалуйста, самостоятельно замените версий в ini-файле текущим интернет-значениям" & vbNewLine & _
@@ -186,6 +186,7 @@ ErrorHandler:
     'проверка актуальности версии Яндекс
     On Error GoTo ErrorHandler
     Dim sUpdateYandexVersion As String = ""
+    sMsg = ""
     Dim iYandexVersion As String = ""
 
     Dim iYV = New clsYandexVersion

@@ -80,7 +80,7 @@ Friend Class Dialogs
     Public Sub Dispose() Implements IDisposable.Dispose
         m_timer.Stop()
         m_timer.Dispose()
-        Assert.True(Unexpected.Count = 0, "Unexpected dialogs: " & String.Join(" | ", Unexpected))
+        Assert.True(Unexpected.Count = 0, "Unexpected dialogs: " & String.Join(" | ", Unexpected) & "; seen: " & String.Join(" | ", Seen))
         Assert.True(m_expected.Count = 0, m_expected.Count & " expected dialog(s) did not appear; seen: " & String.Join(" | ", Seen))
     End Sub
 
