@@ -21,9 +21,19 @@ Friend Class Session
         Dim server As New TileServer
         server.Start(0)
         WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", server.Port)
+        Environment.SetEnvironmentVariable("http_proxy", "http://127.0.0.1:" & server.Port)
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Path.GetTempPath(), "TilesOnLine.Tests"))
         Return server
     End Function
+
+    ''' <summary>A data file beside the DLL (the ini's neighbours, the server's data), put back at the end.</summary>
+    Public Sub SetFile(name As String, text As String)
+        Dim sPath As String = Path.Combine(Dir, name)
+        If Not m_files.ContainsKey(sPath) Then m_files(sPath) = File.ReadAllText(sPath)
+        File.WriteAllText(sPath, text)
+    End Sub
+
+    Private ReadOnly m_files As New Dictionary(Of String, String)
 
     ''' <summary>ini: the ini's text; Nothing for the shipped one, "" for none at all.</summary>
     Public Sub New(Optional ini As String = Nothing)
@@ -53,6 +63,9 @@ Friend Class Session
             f.Close()
         Next
         File.WriteAllText(IniPath, ShippedIni)
+        For Each kv In m_files
+            File.WriteAllText(kv.Key, kv.Value)
+        Next
         Dialogs.Dispose()
     End Sub
 

@@ -1,0 +1,76 @@
+Imports System.Xml
+
+''' <summary>The on-line part of opening the window: the version checks and the layer catalogs.</summary>
+Public Class OnlineTests
+
+    <Fact>
+    Public Sub OpeningUpdatesTheGoogleAndYandexVersionsForTheSession()
+        Using s As New Session
+            s.Dialogs.Expect(String.Join(vbNewLine, "GoogleMap = m@131", "GoogleSat = 66"))
+            s.Command.OnClick()
+            Assert.Contains("YandexMap = 2.16.0" & vbNewLine & "YandexSat = 1.19.0", s.Dialogs.Seen.Last())
+            Assert.Equal(Session.ShippedIni, File.ReadAllText(Session.IniPath))
+        End Using
+        Using s As New Session
+            s.SetFile("versions.txt", File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")) _
+                      .Replace("m@131", "m@130").Replace("GoogleSat=66", "GoogleSat=65").Replace("YandexMap=2.16.0", "YandexMap=2.15.0").Replace("YandexSat=1.19.0", "YandexSat=1.18.0"))
+            s.Open("")
+        End Using
+    End Sub
+
+    Private Shared Function OpenWithKeys(s As Session, keys As Keys) As frmTilesOnLine
+        Dim f As New frmTilesOnLine
+        f.Init(s.App, keys)
+        Return f
+    End Function
+
+    Private Shared Function IniMap(id As String) As XmlNode
+        Dim doc As New XmlDocument
+        doc.Load(Session.IniPath)
+        Return doc.SelectSingleNode("//maps/map[@id='" & id & "']")
+    End Function
+
+    <Fact>
+    Public Sub ShiftMergesTheCatalogsLayersIntoTheIni()
+        Using s As New Session
+            s.Dialogs.Expect("GoogleMap = m@131")
+            Dim f = OpenWithKeys(s, Keys.Shift)
+            Assert.Equal("SPOT Saint Petersburg", f.lstLayers.Items(f.lstLayers.Items.Count - 1))
+            Assert.Equal(9, f.lstLayers.Items.Count)
+            Assert.Equal("http://maps.kosmosnimki.ru/TileSender.ashx?", IniMap("SPOT").SelectSingleNode("URLs/URLBase").InnerText)
+            Assert.Equal("Landsat mosaic", IniMap("LANDSAT").SelectSingleNode("Name").InnerText)
+            Assert.Equal("14", IniMap("LANDSAT").SelectSingleNode("Extent/Zmax").InnerText)
+            Assert.NotNull(IniMap("GoogleMap"))
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AltRebuildsTheListFromTheCatalogsWhenAnsweredYes()
+        Using s As New Session
+            s.Dialogs.Expect("будет полностью обновлен", "Yes")
+            Dim f = OpenWithKeys(s, Keys.Alt)
+            Assert.Equal({"Landsat mosaic", "SPOT Saint Petersburg"}, f.lstLayers.Items.Cast(Of String)().ToArray())
+            f.Close()
+        End Using
+        Using s As New Session
+            s.Dialogs.Expect("будет полностью обновлен", "No")
+            s.Dialogs.Expect("GoogleMap = m@131")
+            Dim f = OpenWithKeys(s, Keys.Alt)
+            Assert.Equal(9, f.lstLayers.Items.Count)
+            f.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ACatalogThatAnswers404IsReportedAndTheIniKept()
+        Using s As New Session
+            s.SetFile("LayersConnect.ini", "http://maps.kosmosnimki.ru/TileSender.ashx?ModeKey=map&MapName=NONE")
+            s.Dialogs.Expect("Не удается обновить список слоев")
+            s.Dialogs.Expect("GoogleMap = m@131")
+            OpenWithKeys(s, Keys.Shift).Close()
+            Assert.Equal(Session.ShippedIni, File.ReadAllText(Session.IniPath))
+        End Using
+    End Sub
+
+End Class
