@@ -1,17 +1,8 @@
 ' Stand-in for ESRI.ArcGIS.Catalog: declares the types and members that TilesOnLine uses.
 ' A folder chosen in the save dialog (CatalogUI's GxDialog) is a GxFolder whose name opens the folder's raster workspace.
 Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
-Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.Catalog
 

@@ -1,16 +1,6 @@
 ' Stand-in for ESRI.ArcGIS.CatalogUI: declares the types and members that TilesOnLine uses.
 ' GxDialog stands in for ArcMap's catalog save dialog: a small form with a path box and OK/Cancel.
-Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geometry
-Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
 Imports ESRI.ArcGIS.Catalog
 
 Namespace ESRI.ArcGIS.CatalogUI

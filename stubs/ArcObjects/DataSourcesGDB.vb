@@ -2,17 +2,7 @@
 ' The in-memory workspace is real: its tables keep their rows in a list and evaluate the where clauses TilesOnLine writes.
 Imports System.Text.RegularExpressions
 Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
-Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.DataSourcesGDB
 

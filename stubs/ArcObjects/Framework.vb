@@ -3,14 +3,6 @@ Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
-Imports ESRI.ArcGIS.Geometry
-Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.Framework
 

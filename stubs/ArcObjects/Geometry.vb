@@ -1,17 +1,7 @@
 ' Stand-in for ESRI.ArcGIS.Geometry: declares the types and members that TilesOnLine uses.
 ' It knows the coordinate systems the code creates (geographic WGS 1984 and three Mercators) and projects between them.
 Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.Geometry
 
