@@ -345,7 +345,7 @@ ErrHnd:
                             If UCase(TilesMeta2.TilesType) = "VIRTUALEARTH" And UCase(TilesMeta2.FileExt) = "PNG" And ImageType = clsImgType.eImageType.itJPEG Then
                                 sWldExt = "jgw"
                             End If
-                            Call WriteWorldFile(sDirZ & sFile & "." & sWldExt, Res, TileRect.L, TileRect.top)
+                            Call WriteWorldFile(sDirZ & sFile & "." & sWldExt, Res, TileRect.L + Res / 2, TileRect.top - Res / 2)
                         End If
                         Dim sAuxName As String = ".aux.xml"
                         Dim sAuxFileName = sFullFileName & sAuxName

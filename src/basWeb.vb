@@ -172,7 +172,7 @@ Module basWeb
                 Next
             End If
             If AddNew = AddUpdate.Add Then
-                sp_map = CreateNewMap2(pScanexMap(i).Name, pScanexMap(i).Title)
+                sp_map = CreateNewMap2(pScanexMap(i).Name, pScanexMap(i).Title, , False)
                 LayerMetaData = New clsMapMetaData
                 LayerMetaData.Map = sp_map
                 With pScanexMap(i)
