@@ -523,9 +523,9 @@ ErrorHandler:
             If bWasStopped Then Exit Sub
 
 
-            ' The argument order differs by type. SCANEX passes bottom before top, while GOOGLE,
-            ' YAHOO and VIRTUALEARTH pass top before bottom. YANDEX first converts the rectangle
-            ' to its own X and Y. Other types delete nothing here.
+            ' The argument order differs by type. SCANEX and YAHOO (whose rows count up) pass
+            ' bottom before top, while GOOGLE and VIRTUALEARTH pass top before bottom. YANDEX first
+            ' converts the rectangle to its own X and Y. Other types delete nothing here.
             If TilesMeta2.TilesType = "SCANEX" Then
                 basTables.DeleteFromRCTable(pT, pRectXY.left, pRectXY.right, pRectXY.bottom, pRectXY.top)
             ElseIf TilesMeta2.TilesType = "YANDEX" Then
@@ -536,7 +536,7 @@ ErrorHandler:
             ElseIf TilesMeta2.TilesType = "GOOGLE" Then
                 basTables.DeleteFromRCTable(pT, pRectXY.left, pRectXY.right, pRectXY.top, pRectXY.bottom)
             ElseIf TilesMeta2.TilesType = "YAHOO" Then
-                basTables.DeleteFromRCTable(pT, pRectXY.left, pRectXY.right, pRectXY.top, pRectXY.bottom)
+                basTables.DeleteFromRCTable(pT, pRectXY.left, pRectXY.right, pRectXY.bottom, pRectXY.top)
             ElseIf TilesMeta2.TilesType = "VIRTUALEARTH" Then
                 basTables.DeleteFromRCTable(pT, pRectXY.left, pRectXY.right, pRectXY.top, pRectXY.bottom)
             End If
@@ -739,7 +739,7 @@ ErrorHandler:
 
         iEInvalid = 0
         sFileName = ""
-        sTileName = basTables.GetWorldFileExt("." & TilesMeta2.FileExt)
+        sTileName = basTables.GetWorldFileExt(TilesMeta2.FileExt)
         sWorldFileExt = sTileName
         SR = TilesMeta2.pSR
 

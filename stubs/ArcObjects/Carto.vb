@@ -1,16 +1,9 @@
 ' Stand-in for ESRI.ArcGIS.Carto: declares the types and members that TilesOnLine uses.
+' Its raster catalog and raster layers keep what they are given and draw nothing (no renderer).
 Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geometry
 Imports ESRI.ArcGIS.Geodatabase
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.Carto
 
@@ -63,19 +56,31 @@ Namespace ESRI.ArcGIS.Carto
         Sub Create(pCatalog As IRasterCatalogTable)
     End Interface
 
+    ''' <summary>The layer of the rasters its catalog table lists; it draws nothing (the stand-in has no renderer).</summary>
     Public Class RasterCatalogLayer
-        Implements IRasterCatalogLayer
-        Public Property CatalogTable As IRasterCatalogTable Implements IRasterCatalogLayer.CatalogTable
+        Implements IRasterCatalogLayer, IRasterCatalogDisplayProps
+        Private m_CatalogTable As IRasterCatalogTable
+        Public ReadOnly Property CatalogTable As IRasterCatalogTable Implements IRasterCatalogLayer.CatalogTable
+            Get
+                Return m_CatalogTable
+            End Get
+        End Property
         Public Sub Create(pCatalog As IRasterCatalogTable) Implements IRasterCatalogLayer.Create
-            Throw New NotImplementedException()
+            m_CatalogTable = pCatalog
         End Sub
         Public Property Name As String Implements ILayer.Name
-        Public Property Visible As Boolean Implements ILayer.Visible
-        Public Property Valid As Boolean Implements ILayer.Valid
+        Public Property Visible As Boolean = True Implements ILayer.Visible
+        ''' <summary>Valid once created from a catalog table.</summary>
+        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
+            Get
+                Return m_CatalogTable IsNot Nothing
+            End Get
+        End Property
         Public Sub Draw(DrawPhase As esriDrawPhase, Display As IDisplay, TrackCancel As ITrackCancel) Implements ILayer.Draw
-            Throw New NotImplementedException()
         End Sub
         Public Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
+        Public Property DrawRastersOnly As Boolean Implements IRasterCatalogDisplayProps.DrawRastersOnly
+        Public Property ResamplingType As rstResamplingTypes Implements IRasterCatalogDisplayProps.ResamplingType
     End Class
 
     Public Interface IRasterCatalogTable
@@ -86,8 +91,8 @@ Namespace ESRI.ArcGIS.Carto
     Public Class RasterCatalogTable
         Implements IRasterCatalogTable
         Public Property Table As ITable Implements IRasterCatalogTable.Table
+        ''' <summary>The stand-in's layer draws nothing and keeps nothing read from the table, so there is nothing to renew.</summary>
         Public Sub Update() Implements IRasterCatalogTable.Update
-            Throw New NotImplementedException()
         End Sub
     End Class
 
@@ -107,18 +112,30 @@ Namespace ESRI.ArcGIS.Carto
         Property Renderer As IRasterRenderer
     End Interface
 
+    ''' <summary>The layer of one raster; it draws nothing (the stand-in has no renderer).</summary>
     Public Class RasterLayer
         Implements IRasterLayer
-        Public Property Raster As IRaster Implements IRasterLayer.Raster
+        Private m_Raster As IRaster
+        Public ReadOnly Property Raster As IRaster Implements IRasterLayer.Raster
+            Get
+                Return m_Raster
+            End Get
+        End Property
+        ''' <summary>As ArcMap does for a picture: named after the raster's file, with an RGB renderer.</summary>
         Public Sub CreateFromRaster(Raster As IRaster) Implements IRasterLayer.CreateFromRaster
-            Throw New NotImplementedException()
+            m_Raster = Raster
+            Name = System.IO.Path.GetFileName(CType(Raster, DataSourcesRaster.Raster).Dataset.CompleteName)
+            Renderer = New RasterRGBRenderer
         End Sub
         Public Property Renderer As IRasterRenderer Implements IRasterLayer.Renderer
         Public Property Name As String Implements ILayer.Name
-        Public Property Visible As Boolean Implements ILayer.Visible
-        Public Property Valid As Boolean Implements ILayer.Valid
+        Public Property Visible As Boolean = True Implements ILayer.Visible
+        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
+            Get
+                Return m_Raster IsNot Nothing
+            End Get
+        End Property
         Public Sub Draw(DrawPhase As esriDrawPhase, Display As IDisplay, TrackCancel As ITrackCancel) Implements ILayer.Draw
-            Throw New NotImplementedException()
         End Sub
         Public Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
     End Class
@@ -145,6 +162,12 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IRasterStretch2
         Property StretchType As esriRasterStretchTypesEnum
     End Interface
+
+    ''' <summary>Keeps its settings; the stand-in draws nothing with them.</summary>
+    Public Class RasterRGBRenderer
+        Implements IRasterRenderer, IRasterRGBRenderer, IRasterStretch2
+        Public Property StretchType As esriRasterStretchTypesEnum Implements IRasterStretch2.StretchType
+    End Class
 
     Public Interface IGraphicsContainerSelect
         ReadOnly Property ElementSelectionCount As Integer

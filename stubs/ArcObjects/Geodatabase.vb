@@ -28,6 +28,8 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriWorkspaceType
+        esriFileSystemWorkspace
+        esriLocalDatabaseWorkspace
         esriRemoteDatabaseWorkspace
     End Enum
 

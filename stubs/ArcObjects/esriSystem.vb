@@ -49,17 +49,45 @@ Namespace ESRI.ArcGIS.esriSystem
         Sub Reset()
     End Interface
 
+    ' Each object once, in the order added; Next gives Nothing after the last.
     Public Class SetClass
+        Implements ISet
+        Private ReadOnly m_Items As New List(Of Object)
+        Private m_Next As Integer
+        Public Sub Add(unk As Object) Implements ISet.Add
+            If Not m_Items.Contains(unk) Then m_Items.Add(unk)
+        End Sub
+        Public Function [Next]() As Object Implements ISet.Next
+            If m_Next >= m_Items.Count Then Return Nothing
+            m_Next += 1
+            Return m_Items(m_Next - 1)
+        End Function
+        Public Sub Reset() Implements ISet.Reset
+            m_Next = 0
+        End Sub
     End Class
 
     Public Interface IArray
+        ReadOnly Property Count As Integer
+        ReadOnly Property Element(Index As Integer) As Object
         Sub Add(unk As Object)
     End Interface
 
     Public Class Array
         Implements IArray
+        Private ReadOnly m_Items As New List(Of Object)
+        Public ReadOnly Property Count As Integer Implements IArray.Count
+            Get
+                Return m_Items.Count
+            End Get
+        End Property
+        Public ReadOnly Property Element(Index As Integer) As Object Implements IArray.Element
+            Get
+                Return m_Items(Index)
+            End Get
+        End Property
         Public Sub Add(unk As Object) Implements IArray.Add
-            Throw New NotImplementedException()
+            m_Items.Add(unk)
         End Sub
     End Class
 
