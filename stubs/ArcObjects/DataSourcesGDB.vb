@@ -38,19 +38,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
     End Class
 
     Public Class AccessWorkspaceFactory
-        Implements IWorkspaceFactory
-        Public Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
-            Throw New NotImplementedException()
-        End Function
-        Public Function Open(ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
-            Throw New NotImplementedException()
-        End Function
-        Public Function OpenFromFile(fileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Throw New NotImplementedException()
-        End Function
-        Public Function IsWorkspace(fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Throw New NotImplementedException()
-        End Function
+        Inherits ESRI.ArcGIS.DataSourcesFile.DeclaredWorkspaceFactory
     End Class
 
     Public Class AccessWorkspaceFactoryClass
@@ -58,19 +46,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
     End Class
 
     Public Class SdeWorkspaceFactory
-        Implements IWorkspaceFactory
-        Public Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
-            Throw New NotImplementedException()
-        End Function
-        Public Function Open(ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
-            Throw New NotImplementedException()
-        End Function
-        Public Function OpenFromFile(fileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Throw New NotImplementedException()
-        End Function
-        Public Function IsWorkspace(fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Throw New NotImplementedException()
-        End Function
+        Inherits ESRI.ArcGIS.DataSourcesFile.DeclaredWorkspaceFactory
     End Class
 
     Public Class SdeWorkspaceFactoryClass
