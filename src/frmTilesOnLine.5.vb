@@ -360,7 +360,7 @@ ErrorHandler:
   ''' Cancelling keeps the focus in the box until the text is numeric. IsNumeric also accepts
   ''' "80.6", which CInt later rounds to 81.
   ''' </summary>
-  Private Sub txtPort_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+  Private Sub txtPort_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles txtPort.Validating
     If Not IsNumeric(CType(sender, TextBox).Text) Then
       MsgBox("not is numeric")
       e.Cancel = True

@@ -88,6 +88,9 @@ Public Class WindowTests
             For Each savePassword In {True, False}
                 Dim f = s.Open()
                 f.TabControl1.SelectedTab = f.TabPage6
+                f.txtPort.Text = "80x"
+                s.Dialogs.Expect("not is numeric")
+                Assert.False(f.ValidateChildren())
                 f.chkProxy.Checked = True
                 f.txtProxyHost.Text = "127.0.0.1"
                 f.txtPort.Text = Session.Server.Port
