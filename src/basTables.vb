@@ -295,7 +295,7 @@ ErrHnd:
                 ElseIf TilesMeta2.TilesType = "Yandex".ToUpper Then
                     basTiles.XY2TLRB(i, j, iZoom, Res, TileRect)
                 ElseIf TilesMeta2.TilesType = "YAHOO".ToUpper Then
-                    basYahoo.XY2TLRB(i, j, iZoom, Res, TileRect)
+                    basYahoo.XY2TLRB(i, j, CShort(iZoom + 1), Res, TileRect)
                 End If
                 ' With no collection, or an empty one, skip keeps its previous value, which starts
                 ' as False, so every tile is handled.

@@ -80,8 +80,12 @@ Public Class TileServer
                 "Content-Type: " & sType & vbCrLf & _
                 "Content-Length: " & aBody.Length & vbCrLf & _
                 "Connection: close" & vbCrLf & vbCrLf)
-            pStream.Write(aHead, 0, aHead.Length)
-            pStream.Write(aBody, 0, aBody.Length)
+            Try
+                pStream.Write(aHead, 0, aHead.Length)
+                pStream.Write(aBody, 0, aBody.Length)
+            Catch ex As IOException
+                ' The client stopped waiting (a slow tile) and closed the connection.
+            End Try
         End Using
     End Sub
 
@@ -143,6 +147,11 @@ Public Class TileServer
                     Case "jpg"
                         sType = "image/jpeg"
                         Return DrawTile(sUrl, ImageFormat.Jpeg)
+                    Case "slow"
+                        ' A tile server slow to answer: the png tile comes after five seconds.
+                        Thread.Sleep(5000)
+                        sType = "image/png"
+                        Return DrawTile(sUrl, ImageFormat.Png)
                     Case Else
                         sType = "text/xml"
                         Return File.ReadAllBytes(Path.Combine(m_DataDir, aLine(1)))
