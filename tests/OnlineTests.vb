@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports System.Xml
 
 ''' <summary>The on-line part of opening the window: the version checks and the layer catalogs.</summary>
@@ -15,6 +16,30 @@ Public Class OnlineTests
             s.SetFile("versions.txt", File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")) _
                       .Replace("m@131", "m@130").Replace("GoogleSat=66", "GoogleSat=65").Replace("YandexMap=2.16.0", "YandexMap=2.15.0").Replace("YandexSat=1.19.0", "YandexSat=1.18.0"))
             s.Open("")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GoogleTerrainIsUpdatedAndEachMessageTellsItsOwnMaps()
+        Dim doc As New XmlDocument
+        doc.LoadXml(Session.ShippedIni)
+        For Each node As XmlNode In doc.SelectNodes("//maps/map[@id!='GoogleMap']").Cast(Of XmlNode)().ToList()
+            node.ParentNode.RemoveChild(node)
+        Next
+        Dim terrain As XmlNode = doc.SelectSingleNode("//maps/map").CloneNode(True)
+        terrain.Attributes("id").Value = "GoogleTerrain"
+        terrain.SelectSingleNode("DirOut").InnerText = "GoogleTerrain"
+        If Directory.Exists(Path.Combine(Path.GetTempPath(), "Images", "GoogleTerrain")) Then Directory.Delete(Path.Combine(Path.GetTempPath(), "Images", "GoogleTerrain"), True)
+        terrain.SelectSingleNode("Params/param[@id='Lyrs']").Attributes("value").Value = "t@125,r@130"
+        doc.SelectSingleNode("//maps").AppendChild(terrain)
+        Using s As New Session(doc.OuterXml)
+            Dim f = s.Open("GoogleTerrain = t@126,r@131")
+            ' No Yandex map: the Google text is not repeated for Yandex.
+            Assert.Single(Regex.Matches(s.Dialogs.Seen.Last(), "GoogleMap = "))
+            f.lstLayers.SetItemChecked(1, True)
+            SyncLock Session.Server.Log
+                Assert.Contains(Session.Server.Log, Function(l) l.Contains("lyrs=t@126,r@131&"))
+            End SyncLock
         End Using
     End Sub
 

@@ -342,13 +342,16 @@ Public Class TileLayerTests
     End Sub
 
     <Fact>
-    Public Sub ACachedYahooTileKeepsItsPlace()
+    Public Sub ACachedYahooTileKeepsItsPlaceAndGetsItsWorldFileAgain()
         Using s As New Session
             Dim f = Open(s)
             f.lstLayers.SetItemChecked(6, True)
             Slide(f, 10)
+            File.Delete(TileFile("YahooMap", 9, 308, 95, "pgw"))
             Slide(f, 9)
-            ' Back at level 9 from the cache: Yahoo's x 308 (asked for as level 10) starts 52 tiles east of the origin.
+            ' Back at level 9 from the cache: Yahoo's x 308 (asked for as level 10) starts 52 tiles east of the origin,
+            ' and the world file written again holds its top-left pixel's centre.
+            AssertTile(TileFile("YahooMap", 9, 308, 95, "png"), "pgw", 52, 96)
             Dim t As ITable = CType(s.Map.Layer(0), IRasterCatalogLayer).CatalogTable.Table
             Dim r = t.Search(New QueryFilter With {.WhereClause = "TileX=308"}, False).NextRow()
             Assert.Equal(52 * T9, CDbl(r.Value(t.FindField("Xmin"))), 3)
