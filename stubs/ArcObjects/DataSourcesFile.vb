@@ -4,10 +4,10 @@ Imports ESRI.ArcGIS.Geodatabase
 
 Namespace ESRI.ArcGIS.DataSourcesFile
 
-    ''' <summary>The workspace factories that no job opens: declared, each member throws.</summary>
+    ''' <summary>The workspace factories that no job opens: declared, each member throws (the in-memory one creates).</summary>
     Public MustInherit Class DeclaredWorkspaceFactory
         Implements IWorkspaceFactory
-        Public Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
+        Public Overridable Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
             Throw New NotImplementedException()
         End Function
         Public Function Open(ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open

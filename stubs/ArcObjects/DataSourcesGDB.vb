@@ -7,18 +7,9 @@ Imports ESRI.ArcGIS.Geodatabase
 Namespace ESRI.ArcGIS.DataSourcesGDB
 
     Public Class InMemoryWorkspaceFactory
-        Implements IWorkspaceFactory
-        Public Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
+        Inherits ESRI.ArcGIS.DataSourcesFile.DeclaredWorkspaceFactory
+        Public Overrides Function Create(WorkspaceDirectory As String, Name As String, ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspaceName
             Return New InMemoryWorkspaceName(Name)
-        End Function
-        Public Function Open(ConnectionProperties As IPropertySet, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
-            Throw New NotImplementedException()
-        End Function
-        Public Function OpenFromFile(fileName As String, hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
-            Throw New NotImplementedException()
-        End Function
-        Public Function IsWorkspace(fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Throw New NotImplementedException()
         End Function
     End Class
 

@@ -43,40 +43,12 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits ISpatialReference
     End Interface
 
-    ' A system that Project cannot convert from or to: geometries in it are left alone.
-    Public Class UnknownCoordinateSystem
-        Implements IUnknownCoordinateSystem
-        Private m_XMin, m_XMax, m_YMin, m_YMax As Double
-        Public ReadOnly Property Name As String Implements ISpatialReference.Name
-            Get
-                Return "Unknown"
-            End Get
-        End Property
-        Public Function HasXYPrecision() As Boolean Implements ISpatialReference.HasXYPrecision
-            Return True
-        End Function
-        Public Sub GetDomain(ByRef XMin As Double, ByRef XMax As Double, ByRef YMin As Double, ByRef YMax As Double) Implements ISpatialReference.GetDomain
-            XMin = m_XMin : XMax = m_XMax : YMin = m_YMin : YMax = m_YMax
-        End Sub
-        Public Sub SetDomain(XMin As Double, XMax As Double, YMin As Double, YMax As Double) Implements ISpatialReference.SetDomain
-            m_XMin = XMin : m_XMax = XMax : m_YMin = YMin : m_YMax = YMax
-        End Sub
-        Public Property ZCoordinateUnit As ILinearUnit Implements ISpatialReference.ZCoordinateUnit
-    End Class
-
-    ''' <summary>
-    ''' A system made by SpatialReferenceEnvironment. Code says which one, and so how Project converts:
-    ''' 4326 geographic WGS 1984 (degrees); 102100 Web Mercator on the auxiliary sphere (3857 and the .prj
-    ''' basGoogle writes are the same system); 54004 World Mercator on the WGS 1984 ellipsoid; 53004 Mercator
-    ''' on a sphere of radius 6371000. Two systems are equal when their codes are.
-    ''' </summary>
-    Friend MustInherit Class CoordinateSystem
-        Implements ISpatialReference2, IClone
-        Friend ReadOnly Code As Integer
+    ''' <summary>A system's name and its XY domain, kept as set.</summary>
+    Public MustInherit Class SpatialReferenceBase
+        Implements ISpatialReference
         Private ReadOnly m_Name As String
-        Private m_XMin, m_XMax, m_YMin, m_YMax As Double
-        Protected Sub New(iCode As Integer, sName As String)
-            Code = iCode
+        Protected m_XMin, m_XMax, m_YMin, m_YMax As Double
+        Protected Sub New(sName As String)
             m_Name = sName
         End Sub
         Public ReadOnly Property Name As String Implements ISpatialReference.Name
@@ -94,6 +66,31 @@ Namespace ESRI.ArcGIS.Geometry
             m_XMin = XMin : m_XMax = XMax : m_YMin = YMin : m_YMax = YMax
         End Sub
         Public Property ZCoordinateUnit As ILinearUnit Implements ISpatialReference.ZCoordinateUnit
+    End Class
+
+    ' A system that Project cannot convert from or to: geometries in it are left alone.
+    Public Class UnknownCoordinateSystem
+        Inherits SpatialReferenceBase
+        Implements IUnknownCoordinateSystem
+        Public Sub New()
+            MyBase.New("Unknown")
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A system made by SpatialReferenceEnvironment. Code says which one, and so how Project converts:
+    ''' 4326 geographic WGS 1984 (degrees); 102100 Web Mercator on the auxiliary sphere (3857 and the .prj
+    ''' basGoogle writes are the same system); 54004 World Mercator on the WGS 1984 ellipsoid; 53004 Mercator
+    ''' on a sphere of radius 6371000. Two systems are equal when their codes are.
+    ''' </summary>
+    Friend MustInherit Class CoordinateSystem
+        Inherits SpatialReferenceBase
+        Implements ISpatialReference2, IClone
+        Friend ReadOnly Code As Integer
+        Protected Sub New(iCode As Integer, sName As String)
+            MyBase.New(sName)
+            Code = iCode
+        End Sub
         Public Function IsXYPrecisionEqual(otherSR As ISpatialReference) As Boolean Implements ISpatialReference2.IsXYPrecisionEqual
             Dim o As CoordinateSystem = TryCast(otherSR, CoordinateSystem)
             Return o IsNot Nothing AndAlso o.m_XMin = m_XMin AndAlso o.m_XMax = m_XMax AndAlso o.m_YMin = m_YMin AndAlso o.m_YMax = m_YMax

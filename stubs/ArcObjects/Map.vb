@@ -151,23 +151,23 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
+        ''' <summary>The layers as a set gives them, in order.</summary>
         Private Class LayerEnumerator
             Implements IEnumLayer
-            Private ReadOnly m_items As ILayer()
-            Private m_next As Integer
+            Private ReadOnly m_set As New SetClass
 
             Public Sub New(items As ILayer())
-                m_items = items
+                For Each pLayer As ILayer In items
+                    m_set.Add(pLayer)
+                Next
             End Sub
 
             Public Function [Next]() As ILayer Implements IEnumLayer.Next
-                If m_next >= m_items.Length Then Return Nothing
-                m_next += 1
-                Return m_items(m_next - 1)
+                Return m_set.Next()
             End Function
 
             Public Sub Reset() Implements IEnumLayer.Reset
-                m_next = 0
+                m_set.Reset()
             End Sub
         End Class
 
