@@ -267,12 +267,12 @@ ERR_PROC:
 
                 Call StopListening()
                 aRCTileLayer(i) = CreateNewLayer(i)
+                Call StartListening()
                 ' Records the scale before ZoomTolayer2 changes it.
                 dPrivScale = pMap.MapScale
                 aRCTileLayer(i).ZoomTolayer2(True)
                 Call SetSliderValue()
                 lblZoom.Text = CStr(SliderZoom.Value * -1)
-                Call StartListening()
             End If
             If Not aRCTileLayer(i) Is Nothing Then
                 pL = aRCTileLayer(i).RCLayer

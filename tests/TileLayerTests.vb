@@ -335,7 +335,8 @@ Public Class TileLayerTests
                       File.ReadAllText(Path.Combine(Session.Dir, "sources.txt")).Replace("mt0.google.com/vt/lyrs=* png", "mt0.google.com/vt/*&x=310&* png"))
             Dim f = Open(s)
             f.lstLayers.SetItemChecked(0, True)
-            Assert.Equal(6, Requests().Length)
+            ' The four that fail are asked for again when the view zooms to the box.
+            Assert.Equal(6, Requests().Distinct().Count())
             Assert.Equal({"9_310_159", "9_310_160"}, Rows(s.Map.Layer(0)))
             Assert.Equal({"9_310_159.png", "9_310_160.png"}, Sorted(Directory.GetFiles(Path.Combine(Cache, "GoogleMap", "9"), "*.png", SearchOption.AllDirectories).Select(Function(p) Path.GetFileName(p))))
         End Using
@@ -355,6 +356,33 @@ Public Class TileLayerTests
             Dim t As ITable = CType(s.Map.Layer(0), IRasterCatalogLayer).CatalogTable.Table
             Dim r = t.Search(New QueryFilter With {.WhereClause = "TileX=308"}, False).NextRow()
             Assert.Equal(52 * T9, CDbl(r.Value(t.FindField("Xmin"))), 3)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AMapCheckedFarFromTheViewAsksForItsTilesAtItsBoxLevel()
+        ' SPOT: Landsat's map with its own layer and box, near Saint Petersburg (fits level 10).
+        Dim doc As New XmlDocument
+        doc.LoadXml(Session.ShippedIni)
+        Dim spot As XmlNode = doc.SelectSingleNode("//map[@id='LANDSAT']").CloneNode(True)
+        spot.Attributes("id").Value = "SPOT"
+        spot.SelectSingleNode("Params/param[@id='LayerName']/@value").Value = "SPOT"
+        spot.SelectSingleNode("Name").InnerText = "SPOT Saint Petersburg"
+        spot.SelectSingleNode("DirOut").InnerText = "SPOT"
+        Dim box() As String = {"Xmin", "3328453", "Ymin", "8318380", "Xmax", "3417508", "Ymax", "8384959"}
+        For i As Integer = 0 To 6 Step 2
+            spot.SelectSingleNode("Extent/" & box(i)).InnerText = box(i + 1)
+        Next
+        doc.SelectSingleNode("//maps").AppendChild(spot)
+        Using s As New Session(doc.OuterXml)
+            Dim f = Open(s)
+            f.lstLayers.SetItemChecked(8, True)
+            f.lstLayers.SetItemChecked(8, False)
+            Mark()
+            ' Landsat's box, 700 km away, fits level 9: its 4 x 4 tiles come at once.
+            f.lstLayers.SetItemChecked(5, True)
+            Assert.Equal(-9, f.SliderZoom.Value)
+            Assert.Equal(Tiles("http://maps.kosmosnimki.ru/TileSender.ashx?ModeKey=tile&MapName=KOSMOSNIMKI&LayerName=LANDSAT&x={0}&y={1}&z=9", 52, 55, 94, 97), Requests())
         End Using
     End Sub
 

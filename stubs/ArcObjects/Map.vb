@@ -48,7 +48,10 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        ''' <summary>The visible bounds, a copy; a new extent is widened to the device's shape.</summary>
+        ''' <summary>
+        ''' The visible bounds, a copy; a new extent is widened to the device's shape, its scale taken in
+        ''' proportion to the bounds', so the bounds set again keep the view as it is.
+        ''' </summary>
         Public Property Extent As IEnvelope Implements IActiveView.Extent
             Get
                 Dim pB As IEnvelope = m_display.Transformation.VisibleBounds
@@ -58,9 +61,9 @@ Namespace ESRI.ArcGIS.Carto
                 Return pEnv
             End Get
             Set(value As IEnvelope)
-                Dim pT As DisplayTransformation = m_display.Transformation
+                Dim pB As IEnvelope = m_display.Transformation.VisibleBounds
                 SetView((value.XMin + value.XMax) / 2, (value.YMin + value.YMax) / 2, _
-                        Math.Max(value.Width / pT.DeviceWidth, value.Height / pT.DeviceHeight) / MetresPerPixel)
+                        m_scale * Math.Max(value.Width / pB.Width, value.Height / pB.Height))
             End Set
         End Property
 
