@@ -312,7 +312,7 @@ ErrorHandler:
         'TilesType
         xel_map.AppendChild(xlayerdef.CreateTextNode(vbCrLf & vbTab))
         xel = xlayerdef.CreateElement(XmlLayerDef.cTilesType)
-        ' Fixed defaults; UpdateLayers2 sets FileExt and URLBase(0) on new entries afterwards.
+        ' Fixed defaults; UpdateLayers2 sets FileExt and URL(0) on new entries afterwards.
         xel.InnerText = "Scanex"
         xel_map.AppendChild(xel)
         xel = Nothing

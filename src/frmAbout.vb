@@ -9,11 +9,11 @@ Friend Class frmAbout
 
     Public Sub New()
         MyBase.New()
-        Me.Text = "About " & My.Application.Info.Title
+        Me.Text = "О программе " & My.Application.Info.Title
         Me.FormBorderStyle = FormBorderStyle.FixedDialog
         Me.ClientSize = New Size(300, 110)
         lblAbout.SetBounds(12, 12, 276, 50)
-        lblAbout.Text = My.Application.Info.Title & vbCrLf & "Version " & My.Application.Info.Version.ToString
+        lblAbout.Text = My.Application.Info.Title & vbCrLf & "Версия " & My.Application.Info.Version.ToString
         cmdOK.SetBounds(213, 75, 75, 23)
         cmdOK.Text = "OK"
         cmdOK.DialogResult = DialogResult.OK

@@ -14,7 +14,7 @@ Friend Class frmEditIniFileExt2
 
     Public Sub New()
         MyBase.New()
-        Me.Text = "Edit ini file"
+        Me.Text = "Редактор INI"
         Me.ClientSize = New Size(600, 440)
         txtIni.Multiline = True
         txtIni.ScrollBars = ScrollBars.Both
@@ -22,9 +22,9 @@ Friend Class frmEditIniFileExt2
         txtIni.SetBounds(8, 8, 584, 390)
         txtIni.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         cmdSave.SetBounds(436, 408, 75, 23)
-        cmdSave.Text = "Save"
+        cmdSave.Text = "Сохранить"
         cmdCancel.SetBounds(517, 408, 75, 23)
-        cmdCancel.Text = "Cancel"
+        cmdCancel.Text = "Отмена"
         cmdCancel.DialogResult = DialogResult.Cancel
         cmdSave.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         cmdCancel.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
@@ -34,7 +34,7 @@ Friend Class frmEditIniFileExt2
 
     Public Sub SetIniPath(ByVal sPath As String)
         sIniPath = sPath
-        Me.Text = "Edit " & sPath
+        Me.Text = "Редактор INI - " & sPath
         If System.IO.File.Exists(sPath) Then txtIni.Text = System.IO.File.ReadAllText(sPath)
     End Sub
 

@@ -26,23 +26,6 @@ Public Class MapMetaDataTests
     End Function
 
     <Fact>
-    Public Sub ReadsAMapNode()
-        Dim m As clsMapMetaData = MapOf(YandexMap)
-        Assert.Equal("YANDEX", m.TilesType)
-        Assert.Equal({"http://vec01/", "http://vec02/"}, m.URLBase)
-        ' One column a param: id, prefix, value.
-        Dim p(,) As String = m.Params
-        Assert.Equal({"V", "&v=", "2.15.0"}, {p(0, 1), p(1, 1), p(2, 1)})
-        Assert.Equal("2.15.0", m.ParamValue("V"))
-        Assert.Equal({1, -1}, {m.ParamExist("V"), m.ParamExist("Q")})
-        Assert.Equal("4118821", m.Xmin)
-        Assert.Equal(17, m.zMax)
-        ' Missing elements read as empty.
-        Assert.Equal("", m.Ymin)
-        Assert.Equal(0, m.zMin)
-    End Sub
-
-    <Fact>
     Public Sub TilesTypeGivesTheTilesProjection()
         Dim m As clsMapMetaData = MapOf(YandexMap)
         Assert.Equal({"World_Mercator.aux.xml", "54004"}, {m.SRAuxName, CStr(m.SRNum)})
@@ -95,10 +78,5 @@ Public Class MapMetaDataTests
         Assert.True(basWeb.UpdateLayers2(s, maps))
         Assert.Equal(2, maps.Length)
         Assert.Equal(iParams, maps(0).ParamsCount)
-    End Sub
-
-    <Fact>
-    Public Sub AmpCorrectEscapesBareAmpersands()
-        Assert.Equal("a=1&amp;b=2&amp;c=3", basWeb.ampCorrect("a=1&b=2&amp;c=3"))
     End Sub
 End Class

@@ -1,17 +1,7 @@
 ' Stand-in for ESRI.ArcGIS.Geodatabase: declares the types and members that TilesOnLine uses.
 ' Fields keep what is set on them; the in-memory tables behind these interfaces are in DataSourcesGDB.vb.
 Imports ESRI.ArcGIS.esriSystem
-Imports ESRI.ArcGIS.SystemUI
-Imports ESRI.ArcGIS.Framework
-Imports ESRI.ArcGIS.ArcMapUI
-Imports ESRI.ArcGIS.Carto
-Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geometry
-Imports ESRI.ArcGIS.DataSourcesRaster
-Imports ESRI.ArcGIS.DataSourcesGDB
-Imports ESRI.ArcGIS.DataSourcesFile
-Imports ESRI.ArcGIS.Catalog
-Imports ESRI.ArcGIS.CatalogUI
 
 Namespace ESRI.ArcGIS.Geodatabase
 

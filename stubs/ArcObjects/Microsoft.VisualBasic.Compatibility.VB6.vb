@@ -1,5 +1,4 @@
 ' Stand-in for Microsoft.VisualBasic.Compatibility.VB6: declares the types and members that TilesOnLine uses.
-Imports ESRI.ArcGIS.Geodatabase
 
 Namespace Microsoft.VisualBasic.Compatibility.VB6
 
