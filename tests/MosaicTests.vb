@@ -165,6 +165,34 @@ Public Class MosaicTests
     End Sub
 
     <Fact>
+    Public Sub MosaicOfTheSelectedTakesOnlyTheTilesTouchingTheSelectedGraphic()
+        ' Google Map at level 12 under an envelope over tiles 2472..2474, 1280..1281; the selected rectangle
+        ' graphic, from the centre of tile 2473, 1281 to that of 2474, 1281, touches those two alone.
+        Const z As Integer = 12
+        Dim t As Double = TileSize(z), r As Double = t / 256
+        Dim x0 As Double = 2473.5 * t - HALF, x1 As Double = 2474.5 * t - HALF, y0 As Double = HALF - 1281.6 * t, y1 As Double = HALF - 1281.4 * t
+        Using s As New Session
+            Dim f = Open(s)
+            Check(f, 0, "GoogleMap")
+            Dim d As String = NewFolder(), m As String = Path.Combine(d, "m.png")
+            DragTiles(s, f, z, 2472, 1280, 2474, 1281)
+            f.UpDownLevel.Value = z
+            ChooseOutput(s, f, m)
+            Dim pPolygon As New Polygon With {.SpatialReference = s.Map.SpatialReference}
+            For Each corner In {New Point With {.X = x0, .Y = y0}, New Point With {.X = x0, .Y = y1}, New Point With {.X = x1, .Y = y1}, New Point With {.X = x1, .Y = y0}}
+                pPolygon.AddPoint(corner)
+            Next
+            CType(s.Map, Map).AddElement(New RectangleElement With {.Geometry = pPolygon})
+            f.chkSelected.Checked = True
+            Dim n As Integer = LogCount()
+            f.cmdMosaic.PerformClick()
+            Assert.Equal({"2473,1281", "2474,1281"}, Requested(n, "mt0\.google\.com/vt/.*&x=(\d+)&y=(\d+)&z=12&"))
+            AssertImage(m, 512, 256, r, 0, 0, -r, 2473 * t - HALF + r / 2, HALF - 1281 * t - r / 2)
+            Directory.Delete(d, True)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheLevelBoxKeepsToTheFirstCheckedMapsLevels()
         Using s As New Session
             Dim f = Open(s)

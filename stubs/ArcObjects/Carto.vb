@@ -183,6 +183,12 @@ Namespace ESRI.ArcGIS.Carto
         Property Geometry As IGeometry
     End Interface
 
+    ''' <summary>A rectangle graphic, as the host's rectangle tool draws it: its geometry alone.</summary>
+    Public Class RectangleElement
+        Implements IElement
+        Public Property Geometry As IGeometry Implements IElement.Geometry
+    End Class
+
     Public Interface IChartSymbol
         Property MaxValue As Double
         Property Value(Index As Integer) As Double

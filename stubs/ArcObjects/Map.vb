@@ -1,6 +1,6 @@
 ' Stand-in for ArcMap's map (ESRI.ArcGIS.Carto.Map), which is also its active view: a device size in
-' pixels, a map scale and an extent that follow each other at 96 dots an inch, the layers, and the
-' draw and delete events. It draws nothing.
+' pixels, a map scale and an extent that follow each other at 96 dots an inch, the layers, the
+' selected graphics, and the draw and delete events. It draws nothing.
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geometry
@@ -16,6 +16,7 @@ Namespace ESRI.ArcGIS.Carto
 
         Private Const MetresPerPixel As Double = 0.0254 / 96
         Private ReadOnly m_layers As New List(Of ILayer)
+        Private ReadOnly m_selectedElements As New List(Of IElement)
         Private ReadOnly m_display As New ScreenDisplay
         Private m_scale As Double = 1
         Private m_sr As ISpatialReference
@@ -109,7 +110,7 @@ Namespace ESRI.ArcGIS.Carto
         ''' <summary>All the layers: every layer of the stand-in is a data layer, whatever the uid.</summary>
         Public ReadOnly Property Layers(Optional uid As UID = Nothing, Optional recursive As Boolean = False) As IEnumLayer Implements IMap.Layers
             Get
-                Return New LayerEnumerator(m_layers.ToArray())
+                Return New SetEnumerator(m_layers.ToArray())
             End Get
         End Property
 
@@ -139,53 +140,60 @@ Namespace ESRI.ArcGIS.Carto
             RaiseEvent ItemDeleted(Layer)
         End Sub
 
-        ''' <summary>The host has no selection tools: the selections are empty.</summary>
+        ''' <summary>The host has no feature layers: the feature selection is empty.</summary>
         Public Property FeatureSelection As ISelection = New EmptySelection Implements IMap.FeatureSelection
+
+        ''' <summary>The host's new graphic: ArcMap adds it to the map's graphics and selects it alone; the
+        ''' stand-in keeps the selection only.</summary>
+        Public Sub AddElement(Element As IElement)
+            m_selectedElements.Clear()
+            m_selectedElements.Add(Element)
+        End Sub
 
         Public ReadOnly Property ElementSelectionCount As Integer Implements IGraphicsContainerSelect.ElementSelectionCount
             Get
-                Return 0
+                Return m_selectedElements.Count
             End Get
         End Property
 
         Public ReadOnly Property SelectedElements As IEnumElement Implements IGraphicsContainerSelect.SelectedElements
             Get
-                Return New EmptySelection
+                Return New SetEnumerator(m_selectedElements.ToArray())
             End Get
         End Property
 
-        ''' <summary>The layers as a set gives them, in order.</summary>
-        Private Class LayerEnumerator
-            Implements IEnumLayer
+        ''' <summary>The layers or the elements as a set gives them, in order.</summary>
+        Private Class SetEnumerator
+            Implements IEnumLayer, IEnumElement
             Private ReadOnly m_set As New SetClass
 
-            Public Sub New(items As ILayer())
-                For Each pLayer As ILayer In items
-                    m_set.Add(pLayer)
+            Public Sub New(items As Object())
+                For Each item As Object In items
+                    m_set.Add(item)
                 Next
             End Sub
 
-            Public Function [Next]() As ILayer Implements IEnumLayer.Next
+            Public Function NextLayer() As ILayer Implements IEnumLayer.Next
                 Return m_set.Next()
             End Function
 
-            Public Sub Reset() Implements IEnumLayer.Reset
+            Public Function NextElement() As IElement Implements IEnumElement.Next
+                Return m_set.Next()
+            End Function
+
+            Public Sub Reset() Implements IEnumLayer.Reset, IEnumElement.Reset
                 m_set.Reset()
             End Sub
         End Class
 
         Private Class EmptySelection
-            Implements ISelection, IEnumFeature, IEnumElement
+            Implements ISelection, IEnumFeature
 
             Public Function NextFeature() As IFeature Implements IEnumFeature.Next
                 Return Nothing
             End Function
 
-            Public Function NextElement() As IElement Implements IEnumElement.Next
-                Return Nothing
-            End Function
-
-            Public Sub Reset() Implements IEnumFeature.Reset, IEnumElement.Reset
+            Public Sub Reset() Implements IEnumFeature.Reset
             End Sub
         End Class
 
