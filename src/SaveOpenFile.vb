@@ -87,6 +87,8 @@ Module SaveOpenFile
 
     Private Declare Function SHGetPathFromIDList Lib "shell32.dll" Alias "SHGetPathFromIDListA" (ByVal pidl As Integer, ByVal pszPath As String) As Integer
 
+    Private Declare Sub CoTaskMemFree Lib "ole32.dll" (ByVal pv As Integer)
+
     Private Declare Function SHBrowseForFolder Lib "shell32.dll" Alias "SHBrowseForFolderA" (ByRef lpBrowseInfo As BROWSEINFO) As Integer
 
     ''' <summary>
@@ -107,9 +109,11 @@ Module SaveOpenFile
         ' first Chr(0).
         szPath = Space(512)
         X = SHGetPathFromIDList(dwIList, szPath)
+        CoTaskMemFree(dwIList)
 
         If X Then
             wPos = InStr(szPath, Chr(0))
+            If wPos = 0 Then wPos = Len(szPath) + 1
             BrowseFolder = Left(szPath, wPos - 1)
         Else
             BrowseFolder = ""
@@ -171,8 +175,12 @@ Module SaveOpenFile
         End If
 
         If blnResult Then
-            ' The dialog returns the path null-terminated inside the padded buffer.
-            FileDialog = Left(OFN.strFile, InStr(1, OFN.strFile, Chr(0)) - 1)
+            ' The path comes back null-terminated inside the padded buffer, or already cut at the null.
+            If InStr(1, OFN.strFile, Chr(0)) = 0 Then
+                FileDialog = OFN.strFile
+            Else
+                FileDialog = Left(OFN.strFile, InStr(1, OFN.strFile, Chr(0)) - 1)
+            End If
         Else
             FileDialog = ""
         End If
@@ -206,7 +214,7 @@ Module SaveOpenFile
         Dim strFilename As String = "test"
         Dim strDialogTitle As String = "Сохранение файла"
         Dim hWnd As Integer = -1
-        Dim fOpenFile As Boolean = True
+        Dim fOpenFile As Boolean = False
         Dim lngFlags As Integer = OFN_PATHMUSTEXIST
 
         Debug.Print(FileDialog(strInitDir, strFilter, intFilterIndex, strDefaultExt, strFilename, strDialogTitle, hWnd, fOpenFile, lngFlags))

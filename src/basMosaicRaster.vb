@@ -136,7 +136,7 @@ ErrorHandler:
             GetVBSupportedPixelType = CInt(ESRI.ArcGIS.Geodatabase.rstPixelType.PT_SHORT)
         ElseIf iPixeltype <= 8 Then
             GetVBSupportedPixelType = CInt(ESRI.ArcGIS.Geodatabase.rstPixelType.PT_LONG)
-        ElseIf iPixeltype > 9 Then
+        ElseIf iPixeltype >= 9 Then
             GetVBSupportedPixelType = CInt(ESRI.ArcGIS.Geodatabase.rstPixelType.PT_FLOAT)
         End If
     End Function

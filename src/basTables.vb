@@ -269,7 +269,6 @@ ErrHnd:
         Dim lTileType As Integer
         Dim ImageType As clsImgType.eImageType
         Dim TileRect As New clsMyType.TLRB
-        Dim TileRect2 As New clsMyType.TLRB
         Dim YandexX, YandexY As Integer
         Dim skip As Boolean = False
         Dim iLast As Integer = -1
@@ -296,6 +295,8 @@ ErrHnd:
                     basTiles.XY2TLRB(i, j, iZoom, Res, TileRect)
                 ElseIf TilesMeta2.TilesType = "YAHOO".ToUpper Then
                     basYahoo.XY2TLRB(i, j, CShort(iZoom + 1), Res, TileRect)
+                Else
+                    basTiles.XY2TLRB(i, j, iZoom, Res, TileRect)
                 End If
                 ' With no collection, or an empty one, skip keeps its previous value, which starts
                 ' as False, so every tile is handled.
@@ -361,7 +362,7 @@ ErrHnd:
                         End If
                     Else
                         ' Missing tiles keep the loop indices, not Yandex numbers.
-                        Dim _upEl As New UploadElement(sFullFileName, i, j, TileRect2)
+                        Dim _upEl As New UploadElement(sFullFileName, i, j, TileRect)
                         UploadList.Add(_upEl)
                     End If
                 End If
@@ -466,7 +467,7 @@ ErrHnd:
 
         If EmbeddedAuxName <> "" Then
             'make file from the embedded file
-            CopyEmbeddedFile(EmbeddedAuxName, FullFileName + ".aux.xml")
+            If Not CopyEmbeddedFile(EmbeddedAuxName, FullFileName + ".aux.xml") Then MsgBox("Can not write " & FullFileName & ".aux.xml")
             Exit Sub
         End If
 
@@ -529,8 +530,8 @@ ErrHnd:
 
     ''' <summary>
     ''' Returns False on any failure, including a missing resource. GetManifestResourceStream then
-    ''' returns Nothing and the StreamReader constructor throws. The resource name is &lt;assembly
-    ''' name&gt;.&lt;EmbeddedFile&gt;.
+    ''' returns Nothing and the StreamReader constructor throws, before the new file is created. The
+    ''' resource name is &lt;assembly name&gt;.&lt;EmbeddedFile&gt;.
     ''' </summary>
     Public Function CopyEmbeddedFile(ByVal EmbeddedFile As String, ByVal NewFile As String) As Boolean
         Try
@@ -545,9 +546,9 @@ ErrHnd:
             'Load the file to a stream
             sr = MyAssembly.GetManifestResourceStream(AssemblyName + "." + EmbeddedFile)
 
+            FileInStream = New StreamReader(sr)
             'Create a filestream to write out the file
             fsStream = New FileStream(NewFile, FileMode.OpenOrCreate)
-            FileInStream = New StreamReader(sr)
 
 
             Dim sWriter As New StreamWriter(fsStream)

@@ -56,8 +56,8 @@ ErrorHandler:
         Res = ResN(Zoom)
         PixSize = Res * iBlockPixSize
 
-        Lon = PixSize * TileY + Res / 2.0#
-        Lat = PixSize * TileX + Res / 2.0#
+        Lon = PixSize * TileX + Res / 2.0#
+        Lat = PixSize * TileY + Res / 2.0#
 
         Exit Sub
 ErrorHandler:

@@ -67,9 +67,11 @@ Module basWeb
                 myProxy = New System.Net.WebProxy(PS.Host, PS.Port)
                 myProxy.Credentials = New NetworkCredential(PS.User, PS.Pass, PS.Domain)
         End Select
-        ' With NoProxy the request keeps the Proxy it was created with.
+        ' With NoProxy the request gets no proxy and connects directly.
         If UseProxy <> eUseProxy.NoProxy Then
             req.Proxy = myProxy
+        Else
+            req.Proxy = Nothing
         End If
         ' Server credentials are always the current user's, whatever the proxy mode.
         req.Credentials = CredentialCache.DefaultCredentials

@@ -12,8 +12,6 @@ Imports ESRI.ArcGIS.Carto
 <ProgId("clsEnumLayer_NET.clsEnumLayer")> _
 Public Class clsEnumLayer
     Implements IEnumLayer
-    '/* S_False is used as the end of file (EOF) marker for the Next function */
-    Const S_FALSE As Integer = 1
     'local variable to hold the layers in memory
     Private m_Set As ISet
     Private Sub Class_Initialize_Renamed()
@@ -32,15 +30,14 @@ Public Class clsEnumLayer
     End Sub
 
     ''' <summary>
-    ''' At the end of the set this raises an error instead of returning Nothing, so callers must
-    ''' trap it to stop looping.
+    ''' At the end of the set this returns Nothing, which ends the callers' loops.
     ''' </summary>
     Private Function IEnumLayer_Next() As ESRI.ArcGIS.Carto.ILayer Implements ESRI.ArcGIS.Carto.IEnumLayer.Next
-        'jump to next member in the set.  If already at the end of the set, raise the S_False error.
+        'jump to next member in the set.  If already at the end of the set, return Nothing.
         Dim mCantNext As ILayer
         mCantNext = m_Set.Next
         If mCantNext Is Nothing Then
-            Err.Raise(S_FALSE)
+            IEnumLayer_Next = Nothing
         Else
             IEnumLayer_Next = mCantNext
         End If

@@ -18,7 +18,7 @@ Public Class clsGoogleVersion
 
     ''' <summary>
     ''' Clears first because PopulateDict adds its keys with Add, which throws on a key already
-    ''' present. CorrectVersion starts as False and stays False unless a parse completes.
+    ''' present. CorrectVersion starts as False and stays False unless a parse found a version.
     ''' </summary>
     Public Function GetGoogleVersion() As Dictionary(Of clsEnumMapType.enMapType, String)
         dic.Clear()
@@ -26,12 +26,14 @@ Public Class clsGoogleVersion
         dic.Add(clsEnumMapType.enMapType.CorrectVersion, False.ToString)
 
         ' Once a parse has succeeded, TryCorrectGoogleVersions makes no request and returns an
-        ' empty string, so this call then returns only the CorrectVersion entry.
+        ' empty string, so this call then returns the versions parsed before.
         Dim sHTML As String = TryCorrectGoogleVersions()
 
         'work with html only if we got it
         If sHTML <> String.Empty Then
             Parce_GoogleHTML(sHTML)
+            PopulateDict()
+        ElseIf _IsCorrectedGoogleVersions Then
             PopulateDict()
         End If
 
@@ -209,8 +211,8 @@ Public Class clsGoogleVersion
                 End If
             End If
 
-            ' Set whenever parsing finishes without an exception, even if no pattern matched.
-            _IsCorrectedGoogleVersions = True
+            ' Set when parsing finishes without an exception and at least one pattern matched.
+            _IsCorrectedGoogleVersions = (VersionGoogleMap & VersionGoogleLabels & VersionGoogleSatellite & VersionGoogleTerrain) <> ""
 
 
         Catch Ex As Exception

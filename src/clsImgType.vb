@@ -73,6 +73,7 @@ Friend Class clsImgType
 
         Finally
             'dispose of everything as it is no longer checked by this point
+            If Not (bmp Is Nothing) Then bmp.Dispose()
             If Not (fs Is Nothing) Then fs.Close()
             bmp = Nothing
         End Try

@@ -561,7 +561,7 @@ ErrHandler:
         ' The element was created in a separate scratch document, so it has to be imported into
         ' MapNode's own document before it can be appended. The URLs element must already exist,
         ' because it is never created here.
-        xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlElement, True))
+        xmlElement = xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlElement, True))
         ' добавляем новую строку и символ табуляции (нужен для красивого вывода)
         xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlDoc.CreateTextNode(vbCrLf & vbTab), True))
         AddURLBase = xmlElement
@@ -592,7 +592,7 @@ ErrHandler:
         xmlAttrib.Value = sValue
         xmlElement.SetAttributeNode(xmlAttrib)
         xmlAttrib = Nothing
-        xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlElement, True))
+        xmlElement = xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlElement, True))
         ' добавляем новую строку и символ табуляции (нужен для красивого вывода)
         xmlNode.AppendChild(xmlNode.OwnerDocument.ImportNode(xmlDoc.CreateTextNode(vbCrLf & vbTab), True))
         AddParam = xmlElement

@@ -329,9 +329,9 @@ ErrorHandler:
         Dim ldXmax As Double, ldYmax As Double
         Dim slkDecimalSeparator As String
         Dim slkDecimalSeparator2 As String
-        ' The other separator is swapped for the installed UI culture's one, so "30.5" and "30,5"
-        ' are both read.
-        slkDecimalSeparator = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+        ' The other separator is swapped for the current culture's one, so "30.5" and "30,5" are
+        ' both read.
+        slkDecimalSeparator = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         slkDecimalSeparator2 = IIf(slkDecimalSeparator = ".", ",", ".")
         Try
             With Me.TilesMeta2
@@ -395,7 +395,8 @@ ErrorHandler:
 
                 ' A running download is stopped and bWasStopped set, so the outer UpdateTable and
                 ' ResumeAfterDownloader leave early instead of adding rows for the old extent. The
-                ' wait loop then blocks until the downloader can take a new list.
+                ' wait loop then blocks until the downloader can take a new list. The flag is clear
+                ' while the update for the new extent runs, then put back for the outer one.
                 If m_pMap.MapScale <= Me.aScales(Me.TilesMeta2.zMin) Or Me.bHasBBox Then
                     bWasStopped = False
                     If Downloader.CanStop Then
@@ -405,7 +406,10 @@ ErrorHandler:
                     Do While Not Downloader.CanStart
                         Application.DoEvents()
                     Loop
+                    Dim bStopped As Boolean = bWasStopped
+                    bWasStopped = False
                     .UpdateTable(.pT)
+                    bWasStopped = bStopped
                 End If
             End If
         End With
@@ -505,7 +509,7 @@ ErrorHandler:
                     .SpatialReference = Me.TilesMeta2.pSR
                     Dim slkDecimalSeparator2 As String
                     Dim slkDecimalSeparator As String
-                    slkDecimalSeparator = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+                    slkDecimalSeparator = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
                     slkDecimalSeparator2 = IIf(slkDecimalSeparator = ".", ",", ".")
                     .XMin = Convert.ToDouble(Replace(Me.TilesMeta2.Xmin, slkDecimalSeparator2, slkDecimalSeparator))
                     .XMax = Convert.ToDouble(Replace(Me.TilesMeta2.Xmax, slkDecimalSeparator2, slkDecimalSeparator))
@@ -638,14 +642,14 @@ ErrorHandler:
         Dim pDummyRaster As IRaster
 
         On Error GoTo ErrorHandler
-        ' pcsType 0 keeps the given reference. Otherwise sSRType must be exactly "proj" or "geo",
-        ' in lower case.
+        ' pcsType 0 keeps the given reference. Otherwise sSRType must be "proj" or "geo", in any
+        ' case.
         If pcsType = 0 Then
             pTSR = pTileSR
         Else
-            If sSRType = "proj" Then
+            If LCase(sSRType) = "proj" Then
                 pTSR = SetProjectedCoordSystem(pcsType)
-            ElseIf sSRType = "geo" Then
+            ElseIf LCase(sSRType) = "geo" Then
                 pTSR = SetGeographicCoordSystem(pcsType)
             Else
                 sMsg = "Не определена проекция для временного растра"
@@ -843,6 +847,9 @@ ErrorHandler:
             ElseIf TilesMeta2.TilesType = "YAHOO" Then
                 basYahoo.XY2TLRB(CType(UploadList.Item(i), UploadElement).X, CType(UploadList.Item(i), UploadElement).Y, _
                 iZoom + 1, Res, TLRB)
+            Else
+                basTiles.XY2TLRB(CType(UploadList.Item(i), UploadElement).X, CType(UploadList.Item(i), UploadElement).Y, _
+                iZoom, Res, TLRB)
             End If
 
             ' Params rows: 0 is the key, 1 the text placed before the value, 2 a literal value for
@@ -906,6 +913,7 @@ ErrorHandler:
             If Not Directory.Exists(sDir) Then Directory.CreateDirectory(sDir)
             On Error Resume Next
             Downloader.Files.Add(New FileDownloader.FileInfo(sFullFileName, sFileName))
+            On Error GoTo ErrorHandler
             ' Cycles through the base URLs. With three URLs, ix goes 0, 1, 2, 0, and it restarts
             ' at 0 on each call.
             ix = IIf(ix + 1 > icBaseUrl - 1, 0, ix + 1)
@@ -974,9 +982,9 @@ ErrorHandler:
             If File.Exists(sName) Then
 
                 ' A PNG-configured Virtual Earth tile that holds JPEG data gets a "jgw" world
-                ' file. The value stays set for the rest of the loop.
+                ' file; every other tile gets the one of its extension.
                 If UCase(Me.TilesMeta2.TilesType) = "VIRTUALEARTH" And Me.TilesMeta2.FileExt = "png" _
-                And iImageType = eImageType.itJPEG Then sWorldFileExt = "jgw"
+                And iImageType = eImageType.itJPEG Then sWorldFileExt = "jgw" Else sWorldFileExt = GetWorldFileExt(Me.TilesMeta2.FileExt)
                 ' The world file name is the tile name without its extension plus the world file
                 ' extension: "a\b.png" becomes "a\b." followed by it. The origin is the centre of
                 ' the top-left pixel. Example: Res=10, L=1000, top=5000 give 1005 and 4995.
@@ -1066,7 +1074,7 @@ ErrorHandler:
         pTileCenter = New Point
         pEnvelopeGEN = Me.m_pAV.Extent
 
-        slkDecimalSeparator = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+        slkDecimalSeparator = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         slkDecimalSeparator2 = IIf(slkDecimalSeparator = ".", ",", ".")
         bInitialExtentReady = False
         Dim iDefaultScale As Integer
@@ -1090,8 +1098,8 @@ ErrorHandler:
                     pTileCenter.Project(.m_pMap.SpatialReference)
                     pEnvelopeGEN.CenterAt(pTileCenter)
                     Me.m_pAV.Extent = pEnvelopeGEN
-                    ' TilesMeta2.Z is applied directly as the map scale here.
-                    If bZoomToStart And Me.TilesMeta2.Z > 0 Then iDefaultScale = Me.TilesMeta2.Z
+                    ' TilesMeta2.Z is the start level, whose scale is applied.
+                    If bZoomToStart And Me.TilesMeta2.Z > 0 Then iDefaultScale = CInt(Me.aScales(Me.TilesMeta2.Z))
                     .m_pMap.MapScale = iDefaultScale
                 Catch ex As Exception
                     sMsg = "Ошибка в операции показать всю карту"
@@ -1117,13 +1125,16 @@ ErrorHandler:
         Dim iNewZoom As Integer
         Dim pEnv As IEnvelope
         Dim pPt As IPoint
+        Dim slkDecimalSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        Dim slkDecimalSeparator2 As String = IIf(slkDecimalSeparator = ".", ",", ".")
         If bHasBBox Then
             Try
                 ldFitScale = FitScale()
                 pPt = New Point
                 pPt.SpatialReference = Me.TilesMeta2.pSR
                 With Me.TilesMeta2
-                    pPt.PutCoords(CDbl(.Xmin) + (CDbl(.Xmax) - CDbl(.Xmin)) / 2, CDbl(.Ymin) + (CDbl(.Ymax) - CDbl(.Ymin)) / 2)
+                    pPt.PutCoords(CDbl(Replace(.Xmin, slkDecimalSeparator2, slkDecimalSeparator)) + (CDbl(Replace(.Xmax, slkDecimalSeparator2, slkDecimalSeparator)) - CDbl(Replace(.Xmin, slkDecimalSeparator2, slkDecimalSeparator))) / 2, _
+                                  CDbl(Replace(.Ymin, slkDecimalSeparator2, slkDecimalSeparator)) + (CDbl(Replace(.Ymax, slkDecimalSeparator2, slkDecimalSeparator)) - CDbl(Replace(.Ymin, slkDecimalSeparator2, slkDecimalSeparator))) / 2)
                 End With
                 pPt.Project(Me.m_pMap.SpatialReference)
 
@@ -1167,6 +1178,8 @@ ErrorHandler:
 
         ldFitScale = Double.MaxValue
         ldInitScale = Me.aScales(Me.TilesMeta2.zMin)
+        Dim slkDecimalSeparator As String = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        Dim slkDecimalSeparator2 As String = IIf(slkDecimalSeparator = ".", ",", ".")
         Try
             If Me.bHasBBox Then
                 Dim ldX, ldY As Long
@@ -1175,8 +1188,8 @@ ErrorHandler:
                 Dim pEnvelope As IEnvelope
                 pEnvelope = New Envelope
                 pEnvelope.SpatialReference = Me.TilesMeta2.pSR
-                pEnvelope.PutCoords(CDbl(Me.TilesMeta2.Xmin), CDbl(Me.TilesMeta2.Ymin), _
-                                    CDbl(Me.TilesMeta2.Xmax), CDbl(Me.TilesMeta2.Ymax))
+                pEnvelope.PutCoords(CDbl(Replace(Me.TilesMeta2.Xmin, slkDecimalSeparator2, slkDecimalSeparator)), CDbl(Replace(Me.TilesMeta2.Ymin, slkDecimalSeparator2, slkDecimalSeparator)), _
+                                    CDbl(Replace(Me.TilesMeta2.Xmax, slkDecimalSeparator2, slkDecimalSeparator)), CDbl(Replace(Me.TilesMeta2.Ymax, slkDecimalSeparator2, slkDecimalSeparator)))
                 pEnvelope.Project(m_pMap.SpatialReference)
 
                 ' Long variables round the sizes to whole map units.
@@ -1209,7 +1222,7 @@ ErrorHandler:
         pTileCenter = New Point
         pEnvelopeGEN = Me.m_pAV.Extent
 
-        slkDecimalSeparator = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+        slkDecimalSeparator = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         slkDecimalSeparator2 = IIf(slkDecimalSeparator = ".", ",", ".")
         ' Requires X, Y and Z > 0. Z is used as a level index into aScales, so it must lie within
         ' zMin to zMax.

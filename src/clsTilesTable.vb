@@ -310,9 +310,9 @@ ErrorHandler:
         '__________________________________________________________
         Dim sDecSymb As String
         Dim sWrongSymb As String
-        ' The other separator is replaced by the installed UI culture's separator. On a "."
+        ' The other separator is replaced by the current culture's separator. On a "."
         ' system, "37,5" becomes "37.5".
-        sDecSymb = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+        sDecSymb = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         sWrongSymb = IIf(sDecSymb = ".", ",", ".")
 
         Dim xmax As Double
@@ -381,7 +381,7 @@ ErrorHandler:
             Try
                 With pEnvBBox
                     .SpatialReference = TilesMeta2.pSR
-                    sDecSymb = System.Globalization.CultureInfo.InstalledUICulture.NumberFormat.NumberDecimalSeparator
+                    sDecSymb = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
                     sWrongSymb = IIf(sDecSymb = ".", ",", ".")
                     .XMin = Convert.ToDouble(Replace(TilesMeta2.Xmin, sWrongSymb, sDecSymb))
                     .XMax = Convert.ToDouble(Replace(TilesMeta2.Xmax, sWrongSymb, sDecSymb))
@@ -614,7 +614,7 @@ ErrorHandler:
         For iBound = 0 To UploadList.Count - 1
             pStatusBar.StepProgressBar()
             ' Each tile's map rectangle is computed with the converter that matches its type.
-            ' Other types leave Tile unchanged.
+            ' Other types use the SCANEX one, as in UpdateRectXY.
             pStatusBar.Message(0) = "Calculate " & TilesMeta2.Name & " " & CType(UploadList.Item(iBound), UploadElement).FileName
             If TilesMeta2.TilesType = "SCANEX" Or TilesMeta2.TilesType = "YANDEX" Then
                 basTiles.XY2TLRB(CType(UploadList.Item(iBound), UploadElement).X, CType(UploadList.Item(iBound), UploadElement).Y, iZoom, Res, Tile)
@@ -622,6 +622,8 @@ ErrorHandler:
                 basGoogle.XY2TLRB(CType(UploadList.Item(iBound), UploadElement).X, CType(UploadList.Item(iBound), UploadElement).Y, CShort(iZoom + 1), Res, Tile)
             ElseIf TilesMeta2.TilesType = "YAHOO" Then
                 basYahoo.XY2TLRB(CType(UploadList.Item(iBound), UploadElement).X, CType(UploadList.Item(iBound), UploadElement).Y, CShort(iZoom + 1), Res, Tile)
+            Else
+                basTiles.XY2TLRB(CType(UploadList.Item(iBound), UploadElement).X, CType(UploadList.Item(iBound), UploadElement).Y, iZoom, Res, Tile)
             End If
 
             'Build sURL & sFileName
@@ -762,7 +764,7 @@ ErrorHandler:
                     End If
                 End If
             End If
-            If Not Err.Number Then
+            If Err.Number = 0 Then
                 iEInvalid = iEInvalid + 1
                 On Error GoTo ErrorHandler
             Else
@@ -770,9 +772,12 @@ ErrorHandler:
             End If
             If System.IO.File.Exists(sFileName) Then
                 ' A VIRTUALEARTH tile expected as png but received as JPEG gets a "jgw" world
-                ' file, so the extension matches the actual content.
+                ' file, so the extension matches the actual content; every other tile gets the one of
+                ' its extension.
                 If UCase(TilesMeta2.TilesType) = "VIRTUALEARTH" And TilesMeta2.FileExt = "png" And iImgType = clsImgType.eImageType.itJPEG Then
                     sTileName = "jgw"
+                Else
+                    sTileName = basTables.GetWorldFileExt(TilesMeta2.FileExt)
                 End If
                 ' Swaps the tile extension for the world file extension. With FileExt "png",
                 ' "a\12.png" becomes "a\12." followed by sTileName.

@@ -194,17 +194,17 @@ Public Class clsYandexVersion
     End Function
 
     Private Sub PopulateDict(ByVal fromYandexDic As Dictionary(Of String, String))
-        ' Expects the keys "map", "sat" and "skl". Empty values add no entry, so callers must
-        ' check that each map type is present.
+        ' Reads the keys "map", "sat" and "skl". Missing keys and empty values add no entry, so
+        ' callers must check that each map type is present.
         _IsCorrectYandexVersions = True
         dic(clsEnumMapType.enMapType.CorrectVersion) = _IsCorrectYandexVersions.ToString
-        If fromYandexDic("map").Length > 0 Then
+        If fromYandexDic.ContainsKey("map") AndAlso fromYandexDic("map").Length > 0 Then
             dic.Add(clsEnumMapType.enMapType.YMap, fromYandexDic("map"))
         End If
-        If fromYandexDic("sat").Length > 0 Then
+        If fromYandexDic.ContainsKey("sat") AndAlso fromYandexDic("sat").Length > 0 Then
             dic.Add(clsEnumMapType.enMapType.YSat, fromYandexDic("sat"))
         End If
-        If fromYandexDic("skl").Length > 0 Then
+        If fromYandexDic.ContainsKey("skl") AndAlso fromYandexDic("skl").Length > 0 Then
             dic.Add(clsEnumMapType.enMapType.YHybrid, fromYandexDic("skl"))
         End If
     End Sub

@@ -53,9 +53,9 @@ Module dbUtil
 
     Public Function LocationSupportsAccess(ByRef sContainer As String) As Boolean
         On Error GoTo EH
-        ' Any path containing ".mdb" counts as a personal geodatabase, including paths to items
-        ' inside it.
-        LocationSupportsAccess = (InStr(sContainer, ".mdb") > 0)
+        ' Any path containing ".mdb", in any case, counts as a personal geodatabase, including
+        ' paths to items inside it.
+        LocationSupportsAccess = (InStr(1, sContainer, ".mdb", CompareMethod.Text) > 0)
         Exit Function
 EH:
         LocationSupportsAccess = False
@@ -276,8 +276,8 @@ EH:
         GetLastBrowseLocation = LastBrowsePath
         Exit Function
 EH:
-        ' "Catalog" is returned when the setting cannot be read.
-        GetLastBrowseLocation = "Catalog"
+        ' The writeable temp location is returned when the setting cannot be read.
+        GetLastBrowseLocation = GetWriteableLocation()
     End Function
 
     Public Function DeleteFile(ByRef sDir As String, ByRef sName As String) As Boolean
@@ -676,7 +676,7 @@ EH:
 
     Public Function CreateSDEFeatureClass(ByRef pFD As IFeatureDataset, _
                                             ByRef name As String, ByRef shapeType As esriGeometryType, _
-                                            ByRef pDomain As IEnvelope)
+                                            ByRef pDomain As ISpatialReference)
         On Error GoTo EH
         Dim pFClass As IFeatureClass, pFieldsEdit As IFields, pOrigFields As IFields
         Dim pUID As UID, pFeat As IFeature
@@ -806,7 +806,7 @@ EH:
                                             ByRef shapeType As esriGeometryType, _
                                             ByRef hasM As Boolean, _
                                             ByRef hasZ As Boolean, _
-                                            ByRef pDomain As IEnvelope) As IFeatureClass
+                                            ByRef pDomain As ISpatialReference) As IFeatureClass
 
         Dim pFields As IFields, pUID As UID, pFClass As IFeatureClass
 
@@ -1339,8 +1339,8 @@ EH:
         Exit Function
 EH:
         ' OpenFeatureClass raising for a missing name is the normal "free to create" path here,
-        ' not a failure.
-        If sVar = "OPEN" Then CanCreateGDBFeatureClass = True : Exit Function
+        ' not a failure. A missing workspace is one.
+        If sVar = "OPEN" And Not pWS Is Nothing Then CanCreateGDBFeatureClass = True : Exit Function
 
         iErr = 1
         SetError(iErr, Err.Description())
@@ -1716,7 +1716,7 @@ EH:
             ' is then the midpoint of the smallest and largest side, for example min 10 and max 50
             ' give 30. Otherwise it is half the largest side, 25 in that example. The starting
             ' value 1 of dMultiplier is counted in this average.
-            If dMultiplier / lFeat > 0.5 Then
+            If dMultiplier / pIDs.Count > 0.5 Then
                 CalcDefaultIndexGridSize = (dMinExt + ((dMaxExt - dMinExt) / 2)) * 1 ' Float scale factor
             Else
                 CalcDefaultIndexGridSize = (dMaxExt / 2) * 1 ' Float scale factor

@@ -374,8 +374,12 @@ L0:
             End If
 
             pSaveAs = pOutMosRaster
-            ' If the format cannot be saved, pOutDS stays Nothing and no raster is written.
-            If pSaveAs.CanSaveAs(s_Format) Then
+            ' A format that cannot be saved is reported, and no raster is written.
+            If Not pSaveAs.CanSaveAs(s_Format) Then
+                sMsg = "Формат " & s_Format & " не поддерживается для сохранения мозаики"
+                MsgBox(sMsg)
+                GoTo L0
+            Else
                 pOutDS = pSaveAs.SaveAs(Me.s_OutRaster, Me.m_pOutWs, Me.s_Format)
                 ' esriWorkspaceType values below the remote database type are the file system and
                 ' local database types. Only these get a world file.
@@ -501,10 +505,10 @@ L0:
                 ' list.
                 On Error GoTo L0
                 pRDataset = basMosaicRaster.OpenRasterDataset(System.IO.Path.GetDirectoryName(rasterName), System.IO.Path.GetFileName(rasterName), True)
+                pRaster = pRDataset.CreateDefaultRaster()
 
 
                 On Error GoTo L1
-                pRaster = pRDataset.CreateDefaultRaster()
                 ' Only files present on disk are added. arrRasters and arrRDatasets stay parallel
                 ' to each other, but their indices do not match table row numbers.
                 ReDim Preserve arrRasters(nCount)
@@ -514,6 +518,9 @@ L0:
                 nCount += 1
             End If
 L0:
+            ' Ends a skipped tile's error, so the next tile that fails is skipped too.
+            On Error GoTo -1
+            On Error GoTo L1
             Err.Clear()
             ' nRow is raised after the bar is set, so the value runs from 0 to RowCount - 1 and
             ' matches Maximum.

@@ -198,8 +198,8 @@ ErrorHandler:
       For Each md In MapMeta
         Select Case md.ID.ToUpper
           Case "YandexMap".ToUpper
-            iYandexVersion = dYandexVersion.Item(clsEnumMapType.enMapType.YMap)
-            If Not md.ParamValue("V") = iYandexVersion Then
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YMap, iYandexVersion) _
+            AndAlso Not md.ParamValue("V") = iYandexVersion Then
               ' Yandex versions are written with the prefix "&amp;v=", while the Google ones use
               ' "v=" or "lyrs=". Keep each prefix as it is for its source.
               md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
@@ -207,15 +207,15 @@ ErrorHandler:
                 "YandexMap = " & iYandexVersion
             End If
           Case "YandexSat".ToUpper
-            iYandexVersion = dYandexVersion.Item(clsEnumMapType.enMapType.YSat)
-            If Not md.ParamValue("V") = iYandexVersion Then
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YSat, iYandexVersion) _
+            AndAlso Not md.ParamValue("V") = iYandexVersion Then
               md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
               sUpdateYandexVersion = sUpdateYandexVersion & vbNewLine & _
                 "YandexSat = " & iYandexVersion
             End If
           Case "YandexHybrid".ToUpper
-            iYandexVersion = dYandexVersion.Item(clsEnumMapType.enMapType.YHybrid)
-            If Not md.ParamValue("V") = iYandexVersion Then
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YHybrid, iYandexVersion) _
+            AndAlso Not md.ParamValue("V") = iYandexVersion Then
               md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
               sUpdateYandexVersion = sUpdateYandexVersion & vbNewLine & _
                 "YandexHybrid = " & iYandexVersion
@@ -319,9 +319,9 @@ ErrorHandler:
       AddHandler _xmlSerializer.UnknownNode, AddressOf xmlSerializer_UnknownNode
       AddHandler _xmlSerializer.UnknownAttribute, AddressOf xmlSerializer_UnknownAttribute
       Dim _reader As New System.IO.FileStream(strFilePath, IO.FileMode.Open)
-      ' Десериализация
-      settings = DirectCast(_xmlSerializer.Deserialize(_reader), clsSettings)
       Try
+        ' Десериализация
+        settings = DirectCast(_xmlSerializer.Deserialize(_reader), clsSettings)
         ' Считываем настройки
         Dim strSettingsVersion As String = settings.SettingsVersion  ' считываем версию настроек
         With Me
@@ -336,7 +336,7 @@ ErrorHandler:
       Catch objException As Exception
         GeneralError(c_sModuleFileName, "RestoreSettings", Err.GetException, Err.GetException.StackTrace)
       Finally
-        ' The reader is closed even when copying the values into the controls fails.
+        ' The reader is closed even when reading the file or copying its values fails.
         _reader.Close()
         _xmlSerializer = Nothing
       End Try

@@ -165,6 +165,29 @@ Public Class MosaicTests
     End Sub
 
     <Fact>
+    Public Sub TilesThatFailToOpenAreLeftOutOfTheMosaic()
+        ' Google Map at level 12: of the cached tiles 2472..2473, 1280..1281 the upper two are no images.
+        Const z As Integer = 12
+        Dim t As Double = TileSize(z), r As Double = t / 256
+        Using s As New Session
+            Dim f = Open(s)
+            Check(f, 0, "GoogleMap")
+            For Each x In {2472, 2473}
+                Dim sDir As String = Path.Combine(Path.GetTempPath(), "Images", "GoogleMap", "12", x.ToString)
+                Directory.CreateDirectory(sDir)
+                File.WriteAllText(Path.Combine(sDir, "12_" & x & "_1280.png"), "no image")
+            Next
+            Dim d As String = NewFolder(), m As String = Path.Combine(d, "m.png")
+            DragTiles(s, f, z, 2472, 1280, 2473, 1281)
+            f.UpDownLevel.Value = z
+            ChooseOutput(s, f, m)
+            f.cmdMosaic.PerformClick()
+            AssertImage(m, 512, 256, r, 0, 0, -r, 2472 * t - HALF + r / 2, HALF - 1281 * t - r / 2)
+            Directory.Delete(d, True)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MosaicOfTheSelectedTakesOnlyTheTilesTouchingTheSelectedGraphic()
         ' Google Map at level 12 under an envelope over tiles 2472..2474, 1280..1281; the selected rectangle
         ' graphic, from the centre of tile 2473, 1281 to that of 2474, 1281, touches those two alone.

@@ -11,6 +11,15 @@ Public Class OnlineTests
             s.Command.OnClick()
             Assert.Contains("YandexMap = 2.16.0" & vbNewLine & "YandexSat = 1.19.0", s.Dialogs.Seen.Last())
             Assert.Equal(Session.ShippedIni, File.ReadAllText(Session.IniPath))
+            ' Asked again, the versions read before are given.
+            Dim v As New clsGoogleVersion
+            v.GetGoogleVersion()
+            Assert.Equal("m@131", v.GetGoogleVersion()(clsEnumMapType.enMapType.GMap))
+        End Using
+        ' A page that names no Google version updates nothing and says so.
+        Using s As New Session
+            s.SetFile("versions.txt", Regex.Replace(File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")), "Google(\w+)=.*", "Google$1=none"))
+            s.Open("Не удалось автоматически обновить текущие версии какрт Гугл")
         End Using
         Using s As New Session
             s.SetFile("versions.txt", File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")) _

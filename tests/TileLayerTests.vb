@@ -163,28 +163,48 @@ Public Class TileLayerTests
         End Using
     End Sub
 
+    ''' <summary>Slides Google Map to level 10 with one tile slow, and acts once n tiles were asked for.</summary>
+    Private Sub SlideToLevel10While(s As Session, f As frmTilesOnLine, slowTile As String, n As Integer, action As Action)
+        s.SetFile("sources.txt", "mt0.google.com/vt/*" & slowTile & "* slow" & vbLf & File.ReadAllText(Path.Combine(Session.Dir, "sources.txt")))
+        Mark()
+        Using t As New Timer With {.Interval = 20}
+            AddHandler t.Tick, Sub()
+                                   If Requests().Length < n Then Exit Sub
+                                   t.Stop()
+                                   action()
+                               End Sub
+            t.Start()
+            Slide(f, 10)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub StopEndsARunningDownloadAndKeepsTheTilesOnDisk()
         Using s As New Session
             Dim f = Open(s)
             f.lstLayers.SetItemChecked(0, True)
             ' Level 10's tiles come column by column, rows upward: 617/321, 617/320, then 617/319, which is slow.
-            s.SetFile("sources.txt", "mt0.google.com/vt/*&x=617&y=319&* slow" & vbLf & File.ReadAllText(Path.Combine(Session.Dir, "sources.txt")))
-            Mark()
-            Using t As New Timer With {.Interval = 20}
-                AddHandler t.Tick, Sub()
-                                       If Requests().Length < 3 Then Exit Sub
-                                       t.Stop()
-                                       f.cmdDownloaderStop.PerformClick()
-                                   End Sub
-                t.Start()
-                Slide(f, 10)
-            End Using
+            SlideToLevel10While(s, f, "&x=617&y=319&", 3, Sub() f.cmdDownloaderStop.PerformClick())
             Assert.Equal(3, Requests().Length)
             Assert.Equal({"10_617_320", "10_617_321"}, Rows(s.Map.Layer(0)))
             Assert.True(File.Exists(TileFile("GoogleMap", 10, 617, 320, "png")))
             Assert.False(File.Exists(TileFile("GoogleMap", 10, 617, 319, "png")))
             Assert.False(f.cmdDownloaderStop.Visible)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub APanDuringADownloadBringsInTheTilesOfTheNewView()
+        Using s As New Session
+            Dim f = Open(s)
+            f.lstLayers.SetItemChecked(0, True)
+            ' Level 10's first tile, 617/321, comes slowly; one tile north the view holds rows 318..320.
+            SlideToLevel10While(s, f, "&x=617&y=321&", 1, Sub()
+                                                              Dim e = s.Map.Extent
+                                                              e.PutCoords(e.XMin, e.YMin + T9 / 2, e.XMax, e.YMax + T9 / 2)
+                                                              s.Map.Extent = e
+                                                          End Sub)
+            Assert.Equal(Tiles("10_{0}_{1}", 617, 620, 318, 320), Rows(s.Map.Layer(0)))
         End Using
     End Sub
 
@@ -308,6 +328,47 @@ Public Class TileLayerTests
         End Using
     End Sub
 
+    ''' <summary>The shipped ini with a copy of Landsat's map, changed by the action.</summary>
+    Private Shared Function IniWithLandsatCopy(change As Action(Of XmlNode)) As String
+        Dim doc As New XmlDocument
+        doc.LoadXml(Session.ShippedIni)
+        Dim copy As XmlNode = doc.SelectSingleNode("//map[@id='LANDSAT']").CloneNode(True)
+        change(copy)
+        doc.SelectSingleNode("//maps").AppendChild(copy)
+        Return doc.OuterXml
+    End Function
+
+    <Fact>
+    Public Sub AMapOfAnotherTileTypeIsTiledAsScanex()
+        Using s As New Session(IniWithLandsatCopy(Sub(m)
+                                                       m.Attributes("id").Value = "OTHER"
+                                                       m.SelectSingleNode("Name").InnerText = "Other"
+                                                       m.SelectSingleNode("DirOut").InnerText = "OTHER"
+                                                       m.SelectSingleNode("TilesType").InnerText = "Kosmosnimki"
+                                                   End Sub))
+            Dim f = Open(s)
+            f.lstLayers.SetItemChecked(8, True)
+            Assert.Equal(Tiles("9_{0}_{1}", 52, 55, 94, 97), Rows(s.Map.Layer(0)))
+            AssertTile(TileFile("OTHER", 9, 52, 94, "jpg"), "jgw", 52, 95)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ABoxWrittenWithADotIsReadWhereTheDecimalsTakeAComma()
+        Dim c As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Using s As New Session(Session.ShippedIni.Replace("<Xmin>4118821<", "<Xmin>4118821.5<").Replace("<Ymax>7558416<", "<Ymax>7558416.5<"))
+            Dim f = Open(s)
+            Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("ru-RU")
+            Try
+                f.lstLayers.SetItemChecked(0, True)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = c
+            End Try
+            AssertView(s, 4191179, 7499152, 1155581.16)
+            Assert.Equal(Tiles("9_{0}_{1}", 308, 310, 159, 160), Rows(s.Map.Layer(0)))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub APanDeletesTheRowsOfTilesLeftOutOfTheView()
         Using s As New Session
@@ -362,19 +423,18 @@ Public Class TileLayerTests
     <Fact>
     Public Sub AMapCheckedFarFromTheViewAsksForItsTilesAtItsBoxLevel()
         ' SPOT: Landsat's map with its own layer and box, near Saint Petersburg (fits level 10).
-        Dim doc As New XmlDocument
-        doc.LoadXml(Session.ShippedIni)
-        Dim spot As XmlNode = doc.SelectSingleNode("//map[@id='LANDSAT']").CloneNode(True)
-        spot.Attributes("id").Value = "SPOT"
-        spot.SelectSingleNode("Params/param[@id='LayerName']/@value").Value = "SPOT"
-        spot.SelectSingleNode("Name").InnerText = "SPOT Saint Petersburg"
-        spot.SelectSingleNode("DirOut").InnerText = "SPOT"
-        Dim box() As String = {"Xmin", "3328453", "Ymin", "8318380", "Xmax", "3417508", "Ymax", "8384959"}
-        For i As Integer = 0 To 6 Step 2
-            spot.SelectSingleNode("Extent/" & box(i)).InnerText = box(i + 1)
-        Next
-        doc.SelectSingleNode("//maps").AppendChild(spot)
-        Using s As New Session(doc.OuterXml)
+        Dim ini As String = IniWithLandsatCopy(
+            Sub(spot)
+                spot.Attributes("id").Value = "SPOT"
+                spot.SelectSingleNode("Params/param[@id='LayerName']/@value").Value = "SPOT"
+                spot.SelectSingleNode("Name").InnerText = "SPOT Saint Petersburg"
+                spot.SelectSingleNode("DirOut").InnerText = "SPOT"
+                Dim box() As String = {"Xmin", "3328453", "Ymin", "8318380", "Xmax", "3417508", "Ymax", "8384959"}
+                For i As Integer = 0 To 6 Step 2
+                    spot.SelectSingleNode("Extent/" & box(i)).InnerText = box(i + 1)
+                Next
+            End Sub)
+        Using s As New Session(ini)
             Dim f = Open(s)
             f.lstLayers.SetItemChecked(8, True)
             f.lstLayers.SetItemChecked(8, False)

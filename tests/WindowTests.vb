@@ -109,6 +109,15 @@ Public Class WindowTests
                 f.cmdSaveProxySettings.PerformClick()
                 f.Close()
             Next
+            ' A damaged settings file is reported, and the window opens with its maps all the same.
+            Dim cfg As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "TilesOnLine", "TilesOnLine.cfg")
+            File.WriteAllText(cfg, "<clsSettings")
+            Try
+                s.Dialogs.Expect("RestoreSettings")
+                Assert.Equal(8, s.Open().lstLayers.Items.Count)
+            Finally
+                File.Delete(cfg)
+            End Try
         End Using
     End Sub
 

@@ -124,11 +124,7 @@ Namespace ESRI.ArcGIS.Carto
             Dim pLayer As ILayer
             Layers.Reset()
             Do
-                Try
-                    pLayer = Layers.Next()
-                Catch ex As Exception When Err.Number = 1
-                    pLayer = Nothing
-                End Try
+                pLayer = Layers.Next()
                 If pLayer Is Nothing Then Exit Do
                 AddLayer(pLayer)
             Loop
