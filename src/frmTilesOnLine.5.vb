@@ -130,32 +130,32 @@ Partial Friend Class frmTilesOnLine
       iGV.SetCustomProxy(txtProxyHost.Text, CInt(txtPort.Text), txtLogin.Text, txtPassword.Text, txtDomain.Text)
     End If
     Dim dGoogleVersion = iGV.GetGoogleVersion
-    ' The version entries are used only when the CorrectVersion entry holds the text "True".
-    ' Otherwise the user is asked to check the ini-file by hand.
+    ' The version entries are used only when the CorrectVersion entry holds the text "True", and
+    ' each only when the page gave it. Otherwise the user is asked to check the ini-file by hand.
     If dGoogleVersion.Item(clsEnumMapType.enMapType.CorrectVersion) = True.ToString Then
       For Each md In MapMeta
         ' IDs are matched without regard to case by upper-casing both sides.
         Select Case md.ID.ToUpper
           Case "GoogleMap".ToUpper
-            If Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GMap) Then
+            If dGoogleVersion.Item(clsEnumMapType.enMapType.GMap) <> "" AndAlso Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GMap) Then
               md.ParamUpdate("Lyrs", "lyrs=", dGoogleVersion.Item(clsEnumMapType.enMapType.GMap), True)
               sUpdateGoogleVersion = sUpdateGoogleVersion & vbNewLine & _
                 "GoogleMap = " & dGoogleVersion.Item(clsEnumMapType.enMapType.GMap)
             End If
           Case "GoogleSat".ToUpper
-            If Not md.ParamValue("V") = dGoogleVersion.Item(clsEnumMapType.enMapType.GSat) Then
+            If dGoogleVersion.Item(clsEnumMapType.enMapType.GSat) <> "" AndAlso Not md.ParamValue("V") = dGoogleVersion.Item(clsEnumMapType.enMapType.GSat) Then
               md.ParamUpdate("V", "v=", dGoogleVersion.Item(clsEnumMapType.enMapType.GSat), True)
               sUpdateGoogleVersion = sUpdateGoogleVersion & vbNewLine & _
                 "GoogleSat = " & dGoogleVersion.Item(clsEnumMapType.enMapType.GSat)
             End If
           Case "GoogleStreet".ToUpper
-            If Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GLabel) Then
+            If dGoogleVersion.Item(clsEnumMapType.enMapType.GLabel) <> "" AndAlso Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GLabel) Then
               md.ParamUpdate("Lyrs", "lyrs=", dGoogleVersion.Item(clsEnumMapType.enMapType.GLabel), True)
               sUpdateGoogleVersion = sUpdateGoogleVersion & vbNewLine & _
                 "GoogleStreet = " & dGoogleVersion.Item(clsEnumMapType.enMapType.GLabel)
             End If
           Case "GoogleTerrain".ToUpper
-            If Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr) Then
+            If dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr) <> "" AndAlso Not md.ParamValue("Lyrs") = dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr) Then
               md.ParamUpdate("Lyrs", "lyrs=", dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr), True)
               sUpdateGoogleVersion = sUpdateGoogleVersion & vbNewLine & _
                 "GoogleTerrain = " & dGoogleVersion.Item(clsEnumMapType.enMapType.GTerr)

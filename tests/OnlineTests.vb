@@ -16,10 +16,15 @@ Public Class OnlineTests
             v.GetGoogleVersion()
             Assert.Equal("m@131", v.GetGoogleVersion()(clsEnumMapType.enMapType.GMap))
         End Using
-        ' A page that names no Google version updates nothing and says so.
+        ' A page that names no Google version updates nothing and says so; one that lacks a version
+        ' updates the others.
         Using s As New Session
             s.SetFile("versions.txt", Regex.Replace(File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")), "Google(\w+)=.*", "Google$1=none"))
             s.Open("Не удалось автоматически обновить текущие версии какрт Гугл")
+        End Using
+        Using s As New Session
+            s.SetFile("versions.txt", File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")).Replace("GoogleMap=m@131", "GoogleMap=none"))
+            s.Open(String.Join(vbNewLine, "значениям", "", "GoogleSat = 66", "Версии карт Яндекс"))
         End Using
         Using s As New Session
             s.SetFile("versions.txt", File.ReadAllText(Path.Combine(Session.Dir, "versions.txt")) _
