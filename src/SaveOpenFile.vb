@@ -176,11 +176,9 @@ Module SaveOpenFile
 
         If blnResult Then
             ' The path comes back null-terminated inside the padded buffer, or already cut at the null.
-            If InStr(1, OFN.strFile, Chr(0)) = 0 Then
-                FileDialog = OFN.strFile
-            Else
-                FileDialog = Left(OFN.strFile, InStr(1, OFN.strFile, Chr(0)) - 1)
-            End If
+            Dim iNull As Integer = InStr(1, OFN.strFile, Chr(0))
+            If iNull = 0 Then iNull = Len(OFN.strFile) + 1
+            FileDialog = Left(OFN.strFile, iNull - 1)
         Else
             FileDialog = ""
         End If
