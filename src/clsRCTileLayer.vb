@@ -371,7 +371,7 @@ ErrorHandler:
     Private Sub MyTransformEvents_VisibleBoundsUpdated(ByVal sender As IDisplayTransformation, ByVal sizeChanged As Boolean) Handles MyTransformEvents.VisibleBoundsUpdated
         On Error GoTo ErrorHandler
         With Me
-            If frmParent.ZoomNotInFoсus Then Exit Sub
+            If frmParent.ZoomNotInFocus Then Exit Sub
             Debug.Print("MyTransformEvents_VisibleBoundsUpdated zoom=" & iZoom)
             ' Set by callers to make extent changes they cause themselves not reload tiles.
             If bSkipMyTransformEvent Then Exit Sub

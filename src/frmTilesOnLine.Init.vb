@@ -126,11 +126,11 @@ ErrorHandler:
     ''' <summary>
     ''' True only while discrete zoom is on and the map scale differs from the last snapped scale.
     ''' </summary>
-    Public Function ZoomNotInFoсus() As Boolean 'зум не соответствует пропорции scale
+    Public Function ZoomNotInFocus() As Boolean 'зум не соответствует пропорции scale
         If (chkDiscreteZoom.CheckState = CheckState.Checked And System.Math.Round(pMap.MapScale, 6) <> System.Math.Round(dPrivScale, 6)) Then
-            ZoomNotInFoсus = True
+            ZoomNotInFocus = True
         Else
-            ZoomNotInFoсus = False
+            ZoomNotInFocus = False
         End If
     End Function
     Private Sub StartListening()
