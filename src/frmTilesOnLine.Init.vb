@@ -153,7 +153,7 @@ ErrorHandler:
 
     End Sub
     ''' <summary>
-    ''' iUpdateIni &amp;H10000 merges the server catalogs into the existing layer list. &amp;H40000
+    ''' iUpdateIni Keys.Shift merges the server catalogs into the existing layer list. Keys.Alt
     ''' asks first, and on Yes rebuilds the list from empty. Any other value skips the update.
     ''' </summary>
     Public Sub Init(ByRef pA As ESRI.ArcGIS.Framework.IApplication, Optional ByVal iUpdateIni As Integer = 0)
@@ -191,13 +191,13 @@ ErrorHandler:
             If Not CreateBlankINI(sIniPath) Is Nothing Then
             End If
         End If
-        If iUpdateIni = &H10000 Or iUpdateIni = &H40000 Then
+        If iUpdateIni = Keys.Shift Or iUpdateIni = Keys.Alt Then
             ' An empty array, so loadINI3 fills it from scratch.
             ReDim bMetaTable(-1)
             oXMLDoc = loadINI3(sIniPath, bMetaTable)
             If Not oXMLDoc Is Nothing Then
                 sMsg = "TilesOnLine.ini будет полностью обновлен, будет создан новый набор слоев. Продолжить?"
-                If iUpdateIni = &H40000 AndAlso MsgBox(sMsg, vbYesNo) = vbYes Then
+                If iUpdateIni = Keys.Alt AndAlso MsgBox(sMsg, vbYesNo) = vbYes Then
                     ReDim bMetaTable(-1)
                 End If
                 UpdateINI(bMetaTable, oXMLDoc, sIniPath)
