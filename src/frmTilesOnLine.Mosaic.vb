@@ -337,7 +337,7 @@ L0:
                     End If
                     If Not arrRasters(i) Is Nothing Then
 
-                        CType(pMosRasters, IRasterCollection).Append(arrRasters(i))  'аппенд поочередно -- очень долго
+                        pMosRasters.Append(arrRasters(i))  'аппенд поочередно -- очень долго
                     End If
                 Next
             Else
