@@ -240,7 +240,7 @@ ErrorHandler:
   '=================================================================================
 #Region "Меню - Файл"
 
-  'MI_002 Меняем проекцию на центросферическую как в Esri Меркатор
+  'Меняем проекцию на центросферическую как в Esri Меркатор
   Private Sub mnuMercatorAuxilarySphere_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMercatorAuxilarySphere.Click
     ' 102100 is the Esri WKID for WGS 1984 Web Mercator (auxiliary sphere). pMap and pAV must be
     ' set before this menu item is used.
