@@ -34,12 +34,12 @@ Public Class clsEnumLayer
     ''' </summary>
     Private Function IEnumLayer_Next() As ESRI.ArcGIS.Carto.ILayer Implements ESRI.ArcGIS.Carto.IEnumLayer.Next
         'jump to next member in the set.  If already at the end of the set, return Nothing.
-        Dim mCantNext As ILayer
-        mCantNext = m_Set.Next
-        If mCantNext Is Nothing Then
+        Dim pLayer As ILayer
+        pLayer = m_Set.Next
+        If pLayer Is Nothing Then
             IEnumLayer_Next = Nothing
         Else
-            IEnumLayer_Next = mCantNext
+            IEnumLayer_Next = pLayer
         End If
     End Function
 

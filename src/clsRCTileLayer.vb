@@ -249,8 +249,7 @@ ErrorHandler:
 
                 ' For a new layer that got no rows, the extent read before the layer was added is
                 ' set again.
-                Dim rowCount As Integer = .pT.RowCount(Nothing)
-                If rowCount = 0 Then m_pAV.Extent = pEnvGEN
+                If .pT.RowCount(Nothing) = 0 Then m_pAV.Extent = pEnvGEN
             End If
         End With
         Exit Sub
@@ -301,14 +300,13 @@ ErrorHandler:
             Me.aRes(i) = ResN(i)
         Next i
 
-        For i = CShort(Me.TilesMeta2.zMin) To CShort(Me.TilesMeta2.zMax)
+        For i = Me.TilesMeta2.zMin To Me.TilesMeta2.zMax
             Me.aScales(i) = mapScale(0, i, 6)
         Next i
         bHasBBox = Me.HasBBox
         ' Starting from 1 makes GetZoom report a change for any other computed level.
         iZoom = 1
-        Dim bb As Boolean
-        bb = GetZoom()
+        GetZoom()
         UpdateRectXY(Me.m_pAV.Extent.Envelope, True)
         Call CreateRCLayer()
 
@@ -796,10 +794,8 @@ ErrorHandler:
         Dim pStepProgressor As IStepProgressor
         Dim pStatusBar As IStatusBar
         Dim sRequestString, sFileName, sDir As String
-        Dim dTileCircum As Double
         Dim sBaseUrl() As String
         Dim icBaseUrl As Short
-        Dim sWorldFileExt As String
 
         On Error GoTo ErrorHandler
         With Downloader
@@ -825,8 +821,6 @@ ErrorHandler:
         icBaseUrl = TilesMeta2.URLBaseCount
         arr = TilesMeta2.Params
         ks = TilesMeta2.ParamsCount
-        sWorldFileExt = GetWorldFileExt("." & TilesMeta2.FileExt)
-        dTileCircum = 256 * Res
         pStatusBar = Me.m_pApp.StatusBar
         pStepProgressor = pStatusBar.ProgressBar
         pStepProgressor.Position = 0
@@ -886,11 +880,9 @@ ErrorHandler:
                             sRequestString = sRequestString & arr(1, j) & iZoom
                         End If
                     Case ("GALILEO")
-                        Dim pGali As String
                         ' Takes the first (3X + Y) mod 8 letters of "Galileo". Example: X=1, Y=0
                         ' gives "Gal"; X=0, Y=0 gives an empty string.
-                        pGali = Mid("Galileo", 1, Math.Abs((CType(UploadList.Item(i), UploadElement).X * 3 + CType(UploadList.Item(i), UploadElement).Y) Mod 8))
-                        sRequestString = sRequestString & arr(1, j) & pGali
+                        sRequestString = sRequestString & arr(1, j) & Mid("Galileo", 1, Math.Abs((CType(UploadList.Item(i), UploadElement).X * 3 + CType(UploadList.Item(i), UploadElement).Y) Mod 8))
                     Case Else
                         sRequestString = sRequestString & arr(1, j) & arr(2, j)
 
@@ -1121,7 +1113,6 @@ ErrorHandler:
         Dim ldFitScale As Double
         Dim ldMapWidth As Double
         Dim ldMapHeight As Double
-        Dim iOldZoom As Integer
         Dim iNewZoom As Integer
         Dim pEnv As IEnvelope
         Dim pPt As IPoint
@@ -1139,8 +1130,7 @@ ErrorHandler:
                 pPt.Project(Me.m_pMap.SpatialReference)
 
                 pEnv = Me.m_pAV.Extent
-                iOldZoom = Me.TilesMeta2.zMin
-                iNewZoom = iOldZoom
+                iNewZoom = Me.TilesMeta2.zMin
 
                 For i As Integer = Me.TilesMeta2.zMin To Me.TilesMeta2.zMax - 1
                     If Me.aScales(i) <> 0 And ldFitScale <= Me.aScales(i) And ldFitScale > Me.aScales(i + 1) Then
@@ -1217,7 +1207,7 @@ ErrorHandler:
         Dim pEnvelopeGEN As IEnvelopeGEN
         Dim slkDecimalSeparator2 As String
         Dim slkDecimalSeparator As String
-        Dim iDefaultScale As Integer
+        Dim iStartZoom As Integer
 
         pTileCenter = New Point
         pEnvelopeGEN = Me.m_pAV.Extent
@@ -1229,7 +1219,7 @@ ErrorHandler:
         If Len(Trim(Me.TilesMeta2.X)) <> 0 And Len(Trim(Me.TilesMeta2.Y)) <> 0 And Me.TilesMeta2.Z > 0 Then
             pTileCenter.X = CDbl(Replace(Me.TilesMeta2.X, slkDecimalSeparator2, slkDecimalSeparator))
             pTileCenter.Y = CDbl(Replace(Me.TilesMeta2.Y, slkDecimalSeparator2, slkDecimalSeparator))
-            iDefaultScale = Me.TilesMeta2.Z
+            iStartZoom = Me.TilesMeta2.Z
         End If
 
         If Not pTileCenter.IsEmpty And Me.Zoom > 0 Then
@@ -1239,7 +1229,7 @@ ErrorHandler:
                     pTileCenter.Project(.m_pMap.SpatialReference)
                     pEnvelopeGEN.CenterAt(pTileCenter)
                     Me.m_pAV.Extent = pEnvelopeGEN
-                    .m_pMap.MapScale = Me.aScales(iDefaultScale)
+                    .m_pMap.MapScale = Me.aScales(iStartZoom)
                 Catch ex As Exception
                     sMsg = "Ошибка в операции показать начальное положение карты"
                     MsgBox(sMsg & vbNewLine & ex.Message, MsgBoxStyle.Exclamation, _
