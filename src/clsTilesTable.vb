@@ -460,15 +460,12 @@ ErrorHandler:
             pQF = New QueryFilter
             pT.DeleteSearchedRows(pQF)
         Else
-            Dim TilesSR As ISpatialReference
             Dim pGeomColl As IGeometryCollection
             Dim pFeat As IFeature, pEnumFeat As IEnumFeature
             Dim pEnumElem As IEnumElement
             Dim pElem As IElement
             Dim pGraphContSel As IGraphicsContainerSelect
             pGeomColl = New GeometryBag
-
-            TilesSR = TilesMeta2.pSR
 
             'Update table if it is needed. Append not exists rows, delete needless Rows
             'Put in UploadList records with needless files in Directory
@@ -570,11 +567,9 @@ ErrorHandler:
         Dim ParamsCount As Short
         Dim iCurrURL As Short
 
-        Dim sWorldFileExt As String
         Dim Tile As clsMyType.TLRB
         Dim sPar As String
 
-        Dim d As Double
         Dim pStatusBar As IStatusBar
         Dim pStepProg As IStepProgressor
         Dim sTitle As String
@@ -600,8 +595,6 @@ ErrorHandler:
         Params = TilesMeta2.Params
         ParamsCount = TilesMeta2.ParamsCount
 
-        sWorldFileExt = basTables.GetWorldFileExt("." & TilesMeta2.FileExt)
-        d = 256 * Res
         'Ready!
 
         pStatusBar = m_pApp.StatusBar
@@ -728,8 +721,8 @@ ErrorHandler:
         Dim iImgType As clsImgType.eImageType
         Dim fileinf As FileInfo
 
+        Dim sWorldFileName As String
         Dim sWorldFileExt As String
-        Dim sTileName As String
         Dim SR As ISpatialReference
         Dim x As Integer
         Dim y As Integer
@@ -741,8 +734,7 @@ ErrorHandler:
 
         iEInvalid = 0
         sFileName = ""
-        sTileName = basTables.GetWorldFileExt(TilesMeta2.FileExt)
-        sWorldFileExt = sTileName
+        sWorldFileExt = basTables.GetWorldFileExt(TilesMeta2.FileExt)
         SR = TilesMeta2.pSR
 
         On Error GoTo ErrorHandler
@@ -775,16 +767,16 @@ ErrorHandler:
                 ' file, so the extension matches the actual content; every other tile gets the one of
                 ' its extension.
                 If UCase(TilesMeta2.TilesType) = "VIRTUALEARTH" And TilesMeta2.FileExt = "png" And iImgType = clsImgType.eImageType.itJPEG Then
-                    sTileName = "jgw"
+                    sWorldFileExt = "jgw"
                 Else
-                    sTileName = basTables.GetWorldFileExt(TilesMeta2.FileExt)
+                    sWorldFileExt = basTables.GetWorldFileExt(TilesMeta2.FileExt)
                 End If
                 ' Swaps the tile extension for the world file extension. With FileExt "png",
-                ' "a\12.png" becomes "a\12." followed by sTileName.
-                sWorldFileExt = Mid(sFileName, 1, Len(sFileName) - Len(TilesMeta2.FileExt)) & sTileName
+                ' "a\12.png" becomes "a\12." followed by sWorldFileExt.
+                sWorldFileName = Mid(sFileName, 1, Len(sFileName) - Len(TilesMeta2.FileExt)) & sWorldFileExt
                 ' The world file holds the centre of the upper-left pixel. With L = 1000, top =
                 ' 2000 and Res = 2, that is (1001, 1999).
-                WriteWorldFile(sWorldFileExt, Res, CType(UploadList.Item(iBound), UploadElement).Rect.L + (Res / 2), CType(UploadList.Item(iBound), UploadElement).Rect.top - (Res / 2))
+                WriteWorldFile(sWorldFileName, Res, CType(UploadList.Item(iBound), UploadElement).Rect.L + (Res / 2), CType(UploadList.Item(iBound), UploadElement).Rect.top - (Res / 2))
                 SetRasterSpatRef(sFileName, SR, TilesMeta2.SRAuxName)
                 ' YANDEX rows store X and Y converted from the SCANEX grid. Other types store the
                 ' grid X and Y unchanged.
