@@ -50,9 +50,7 @@ Public Class clsGoogleVersion
 
         Me.m_proxy = New WebProxy(Host, Port)
 
-        Dim Credentials As System.Net.NetworkCredential
-        Credentials = New NetworkCredential(UserName, Pwd, Domain)
-        Me.m_proxy.Credentials = Credentials
+        Me.m_proxy.Credentials = New NetworkCredential(UserName, Pwd, Domain)
         isUseCustomProxy = True
 
     End Sub
@@ -128,7 +126,7 @@ Public Class clsGoogleVersion
                     Finally
                         ' Runs even if reading throws, so the response and its connection are
                         ' released.
-                        If Not response Is Nothing Then DirectCast(response, IDisposable).Dispose()
+                        If Not response Is Nothing Then response.Dispose()
                     End Try
 
                 Catch ex As Exception
@@ -154,13 +152,13 @@ Public Class clsGoogleVersion
             Dim Regex1 As Regex
             Dim Groups As GroupCollection
             Dim cnt As Integer
-            Dim mtacho As Match
+            Dim match As Match
 
             ' --- extract mapVersion
             Regex1 = New Regex("http://mt0\.google\.com/vt/lyrs=m@(\d+)", RegexOptions.IgnoreCase)
-            mtacho = Regex1.Match(html)
-            If mtacho.Success Then
-                Groups = mtacho.Groups
+            match = Regex1.Match(html)
+            If match.Success Then
+                Groups = match.Groups
                 ' Groups.Count includes the whole match as group 0, so a successful match has at
                 ' least two groups.
                 cnt = Groups.Count
@@ -174,9 +172,9 @@ Public Class clsGoogleVersion
 
             ' --- extract labels
             Regex1 = New Regex("http://mt0\.google\.com/vt/lyrs=h@(\d+)", RegexOptions.IgnoreCase)
-            mtacho = Regex1.Match(html)
-            If mtacho.Success Then
-                Groups = mtacho.Groups
+            match = Regex1.Match(html)
+            If match.Success Then
+                Groups = match.Groups
                 cnt = Groups.Count
                 If cnt > 0 Then
                     VersionGoogleLabels = String.Format("h@{0}", Groups(1).Value)
@@ -186,9 +184,9 @@ Public Class clsGoogleVersion
 
             ' --- extract other
             Regex1 = New Regex("http://khm0\.google\.com/kh/v=(\d+)", RegexOptions.IgnoreCase)
-            mtacho = Regex1.Match(html)
-            If mtacho.Success Then
-                Groups = mtacho.Groups
+            match = Regex1.Match(html)
+            If match.Success Then
+                Groups = match.Groups
                 cnt = Groups.Count
                 If cnt > 0 Then
                     ' "kh/v=45" gives "45" for the main and Korea entries and "s@45" for China.
@@ -200,9 +198,9 @@ Public Class clsGoogleVersion
 
             ' --- extract terrain v
             Regex1 = New Regex("http://mt0.google.com/vt/lyrs=t@(\d+),r@(\d+)", RegexOptions.IgnoreCase)
-            mtacho = Regex1.Match(html)
-            If mtacho.Success Then
-                Groups = mtacho.Groups
+            match = Regex1.Match(html)
+            If match.Success Then
+                Groups = match.Groups
                 cnt = Groups.Count
                 If cnt > 1 Then
                     ' "lyrs=t@1,r@2" gives "t@1,r@2".

@@ -26,7 +26,7 @@ Friend Class clsImgType
 
     Public ReadOnly Property ImageType() As eImageType
         Get
-            Return CType(m_ImageType, eImageType)
+            Return m_ImageType
         End Get
     End Property
 

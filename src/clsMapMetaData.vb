@@ -239,8 +239,7 @@ ErrHandler:
     Public ReadOnly Property URLBaseCount() As Short
         Get
             On Error GoTo ErrHandler
-            Dim lstNodes As XmlNodeList = MapNode.SelectNodes("URLs/URLBase")
-            URLBaseCount = lstNodes.Count
+            URLBaseCount = MapNode.SelectNodes("URLs/URLBase").Count
             Exit Property
 ErrHandler:
             URLBaseCount = 0
@@ -280,8 +279,7 @@ ErrHandler:
     Public ReadOnly Property ParamsCount() As Short
         Get
             On Error GoTo ErrHandler
-            Dim lstNodes As XmlNodeList = MapNode.SelectNodes("Params/param")
-            ParamsCount = lstNodes.Count
+            ParamsCount = MapNode.SelectNodes("Params/param").Count
             Exit Property
 ErrHandler:
             ParamsCount = 0
@@ -609,7 +607,6 @@ ErrHandler:
     ' *******************процедуры удаления нового параметра****************************
     Public Function DelParam(ByVal iParamNum As Integer) As Boolean
         On Error GoTo ErrHandler
-        On Error GoTo ErrHandler
         Dim xmlNode As XmlNode
         Dim iterNode As XmlNode
         Dim lstNodes As XmlNodeList
@@ -637,7 +634,6 @@ ErrHandler:
     End Function
     '*************UrlBase
     Public Function DelUrlBase(ByVal iParamNum As Integer) As Boolean
-        On Error GoTo ErrHandler
         On Error GoTo ErrHandler
         Dim xmlNode As XmlNode
         Dim iterNode As XmlNode

@@ -42,13 +42,13 @@ Public Class clsScanexMap
 
     End Sub
 
-    Public Sub New(ByVal pSteram As IO.Stream)
+    Public Sub New(ByVal pStream As IO.Stream)
         Map = Nothing
         Layers = Nothing
         Try
             XMlDoc = New Xml.XmlDocument
             XMlDoc.XmlResolver = Nothing
-            XMlDoc.Load(pSteram)
+            XMlDoc.Load(pStream)
         Catch ex As Exception
             XMlDoc = Nothing
             Exit Sub

@@ -51,8 +51,7 @@ Public Class clsYandexVersion
     ''' </summary>
     Public Sub SetCustomProxy(ByVal Host As String, ByVal Port As Integer, ByVal UserName As String, ByVal Pwd As String, ByVal Domain As String)
         m_proxy = New WebProxy(Host, Port)
-        Dim cred As New NetworkCredential(UserName, Pwd, Domain)
-        m_proxy.Credentials = cred
+        m_proxy.Credentials = New NetworkCredential(UserName, Pwd, Domain)
         isUseCustomProxy = True
     End Sub
 
@@ -105,8 +104,7 @@ Public Class clsYandexVersion
             Dim match As Match = search.Match(html)
             If match.Success Then
                 Dim gr As GroupCollection = match.Groups
-                Dim count As Integer = gr.Count
-                If count > 0 Then
+                If gr.Count > 0 Then
                     result = gr.Item(1).Value
                     result = Replace(result, "\x26", "&")
                     result = Replace(result, "\", "")
@@ -129,8 +127,7 @@ Public Class clsYandexVersion
             Dim match As Match = search.Match(strScr)
             If match.Success Then
                 Dim gr As GroupCollection = match.Groups
-                Dim count As Integer = gr.Count
-                If count > 0 Then
+                If gr.Count > 0 Then
                     result = gr.Item(1).Value
                 End If
             End If
@@ -149,8 +146,7 @@ Public Class clsYandexVersion
             Dim match As Match = search.Match(html)
             If match.Success Then
                 Dim gr As GroupCollection = match.Groups
-                Dim count As Integer = gr.Count
-                If count > 0 Then
+                If gr.Count > 0 Then
                     result = gr.Item(1).Value
                 End If
             End If
@@ -173,8 +169,7 @@ Public Class clsYandexVersion
             Dim match As Match = search.Match(html)
             If match.Success Then
                 Dim gr As GroupCollection = match.Groups
-                Dim count As Integer = gr.Count
-                If count > 0 Then
+                If gr.Count > 0 Then
                     s = gr.Item(1).Value
                     Dim verArr() As String = Split(s, ",")
                     For Each el As String In verArr
