@@ -79,21 +79,21 @@ Module basGoogle
         pEnv_WGS = cloner.Clone()
 
         pEnv_WGS.Project(pWGS84)
-        Dim TL() As Integer, BR() As Integer
+        Dim TR() As Integer, BL() As Integer
 
         ' NumXY reads the module-level Level, so it must be set before the corner lookups.
         Level = Zoom
         ' The minimum corner gives the left column and bottom row, and the maximum corner gives
         ' the right column and top row, since rows count down from north.
-        BR = NumXY(pEnv_WGS.YMin, pEnv_WGS.XMin)
-        TL = NumXY(pEnv_WGS.YMax, pEnv_WGS.XMax)
+        BL = NumXY(pEnv_WGS.YMin, pEnv_WGS.XMin)
+        TR = NumXY(pEnv_WGS.YMax, pEnv_WGS.XMax)
 
 
         ' Return RECTangle. RECT fields: top, left, bottom, right
-        pRect.top = TL(1)   ' Y
-        pRect.bottom = BR(1)   ' Y
-        pRect.left = BR(0)   ' X
-        pRect.right = TL(0)  ' X
+        pRect.top = TR(1)   ' Y
+        pRect.bottom = BL(1)   ' Y
+        pRect.left = BL(0)   ' X
+        pRect.right = TR(0)  ' X
 
         Exit Sub
 

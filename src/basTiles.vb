@@ -94,10 +94,9 @@ ErrorHandler:
         Dim cloneEnv As IEnvelope
         On Error GoTo ErrorHandler
 
-        ' This is the same 256-pixel tile size as iBlockPixSize. Int floors, so negative
-        ' coordinates give negative indices: YMin -5000 and YMax 30000 with 20000 m tiles give
-        ' Bottom -1 and Top 2.
-        PixSize = Res * 256
+        ' Int floors, so negative coordinates give negative indices: YMin -5000 and YMax 30000
+        ' with 20000 m tiles give Bottom -1 and Top 2.
+        PixSize = Res * iBlockPixSize
         ' Project changes the geometry in place, so the caller's envelope is cloned first.
         clone = CType(pEnv, IClone)
         cloneEnv = clone.Clone
@@ -124,15 +123,12 @@ ErrorHandler:
     Public Function SetProjectedCoordSystem(ByRef pcsType As Integer) As ISpatialReference
 
         Dim pSpatRefFact As ISpatialReferenceFactory2
-        Dim pProjCoordSys As IProjectedCoordinateSystem
 
         On Error GoTo ErrorHandler
 
         pSpatRefFact = New SpatialReferenceEnvironment
 
-        pProjCoordSys = pSpatRefFact.CreateProjectedCoordinateSystem(pcsType)
-
-        SetProjectedCoordSystem = pProjCoordSys
+        SetProjectedCoordSystem = pSpatRefFact.CreateProjectedCoordinateSystem(pcsType)
 
         Exit Function
 
@@ -141,10 +137,9 @@ ErrorHandler:
     End Function
 
 
-    Function SetGeographicCoordSystem(ByRef pcsType As Integer) As ISpatialReference
+    Function SetGeographicCoordSystem(ByRef gcsType As Integer) As ISpatialReference
 
         Dim pSpatRefFact As ISpatialReferenceFactory2
-        Dim pGeoCoordSys As IGeographicCoordinateSystem
 
 
         On Error GoTo ErrorHandler
@@ -152,9 +147,7 @@ ErrorHandler:
 
         pSpatRefFact = New SpatialReferenceEnvironment
 
-        pGeoCoordSys = pSpatRefFact.CreateGeographicCoordinateSystem(pcsType)
-
-        SetGeographicCoordSystem = pGeoCoordSys
+        SetGeographicCoordSystem = pSpatRefFact.CreateGeographicCoordinateSystem(gcsType)
 
         Exit Function
 ErrorHandler:
@@ -202,14 +195,11 @@ ErrorHandler:
     ' Returns map scale by Latitude and Tile
     ' ===========================================================================
     Public Function mapScale(ByRef LatDD As Double, ByRef Zoom As Short, Optional ByVal iDigits As Integer = 6) As Double
-        Dim s As Double
         On Error GoTo ErrorHandler
         ' Scale shrinks with cos(latitude) and halves per zoom; Atan(1) * 4 / 180 turns degrees
         ' into radians. At the equator zoom 1 gives about 295828776.36, and at latitude 60 it
         ' gives half that.
-        s = 591657552.727273# * Cos(LatDD * Atan(1) * 4 / 180) / (2 ^ Zoom)
-
-        mapScale = Math.Round(s, iDigits)
+        mapScale = Math.Round(591657552.727273# * Cos(LatDD * Atan(1) * 4 / 180) / (2 ^ Zoom), iDigits)
         Exit Function
 ErrorHandler:
         GeneralError(c_sModuleFileName, "mapScale ", Err.GetException, Err.GetException.StackTrace)
@@ -217,7 +207,7 @@ ErrorHandler:
     ''' <summary>
     ''' Writes the equator scales for zoom 1 to 17 to the debug output.
     ''' </summary>
-    Public Sub ss()
+    Public Sub PrintScales()
         Dim Zoom As Short
         On Error GoTo ErrorHandler
 

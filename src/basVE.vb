@@ -14,11 +14,11 @@ Module basVE
         Dim iLevel As Integer
         Dim iByteSumm As Long
         Dim iDigit As Integer
-        Dim sDigit As String
+        Dim sQuadKey As String
 
         On Error GoTo ErrorHandler
 
-        sDigit = ""
+        sQuadKey = ""
         For iLevel = Level To 1 Step -1
             iDigit = 0
             iByteSumm = 2 ^ (iLevel - 1)
@@ -32,10 +32,10 @@ Module basVE
             End If
 
 
-            sDigit = sDigit + Microsoft.VisualBasic.Trim(CStr(iDigit))
+            sQuadKey = sQuadKey + Microsoft.VisualBasic.Trim(CStr(iDigit))
         Next
 
-        getVETileQuadKey = sDigit
+        getVETileQuadKey = sQuadKey
 
         Exit Function
 

@@ -48,7 +48,6 @@ Module basWeb
         Dim myProxy As System.Net.IWebProxy
         Dim xmlLayers As XmlDocument = New XmlDocument()
         Dim e As Exception
-        Dim enc As System.Text.Encoding
         ' No resolver, so loading never fetches external DTDs or entities named in the response.
         xmlLayers.XmlResolver = Nothing
         req = WebRequest.Create(URL)
@@ -87,8 +86,7 @@ Module basWeb
         If resp.StatusCode = HttpStatusCode.OK Then
             Try
                 ' The body is read as UTF-8 regardless of any charset the server declares.
-                enc = System.Text.Encoding.UTF8
-                stream = New System.IO.StreamReader(resp.GetResponseStream, enc)
+                stream = New System.IO.StreamReader(resp.GetResponseStream, System.Text.Encoding.UTF8)
                 xmlLayers.Load(stream)
 
                 stream.Close()

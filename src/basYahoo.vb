@@ -115,7 +115,7 @@ L0:
     Private Function CreateProjFile() As String
         On Error GoTo L0
         Dim sPrjFileName As String
-        Dim sPrjFilePath As String = System.IO.Path.GetTempPath
+        Dim sTempFolder As String = System.IO.Path.GetTempPath
 
         sPrjFileName = "WGS_1984_Web_Mercator_Auxiliary_Sphere.prj"
 
@@ -124,12 +124,12 @@ L0:
         ' Single quotes become double quotes in the written file.
         sContent = Replace(sContent, "'", Chr(34))
 
-        If Not File.Exists(System.IO.Path.Combine(sPrjFilePath, sPrjFileName)) Then
-            Dim sr As StreamWriter = File.CreateText(System.IO.Path.Combine(sPrjFilePath, sPrjFileName))
+        If Not File.Exists(System.IO.Path.Combine(sTempFolder, sPrjFileName)) Then
+            Dim sr As StreamWriter = File.CreateText(System.IO.Path.Combine(sTempFolder, sPrjFileName))
             sr.Write(sContent)
             sr.Close()
         End If
-        Return (System.IO.Path.Combine(sPrjFilePath, sPrjFileName))
+        Return (System.IO.Path.Combine(sTempFolder, sPrjFileName))
 L0:
         GeneralError(c_sModuleFileName, "CreateProjFile", Err.GetException, Err.GetException.StackTrace)
     End Function
