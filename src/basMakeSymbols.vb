@@ -295,15 +295,15 @@ Friend Module basMakeSymbols
     '/A pattern of evenly spaced lines
     Public Function MakeNewLineFillSymbol() As ISymbol
 
-        Dim pMF As ILineFillSymbol
+        Dim pLF As ILineFillSymbol
 
-        pMF = New LineFillSymbol
-        With pMF
+        pLF = New LineFillSymbol
+        With pLF
             ' The line spacing is 1.5 times the shared size. For example, 4 gives 6.
             .Separation = m_dSize * 1.5
             .LineSymbol = MakeNewSimpleLineSymbol()
         End With
-        MakeNewLineFillSymbol = pMF
+        MakeNewLineFillSymbol = pLF
     End Function
     '/ Multiple layers of fills combined in one symbol
     Public Function MakeNewMultiLayerFillSymbol() As ISymbol
@@ -541,7 +541,7 @@ Friend Module basMakeSymbols
         ' Rnd returns a value from 0 up to but not including 1, so this gives 1 through 16777215
         ' after CInt rounding. For example, Rnd = 0.5 gives 8388608. The result always fits in
         ' 24-bit RGB and is never 0.
-        clrRGB.RGB = System.Convert.ToUInt32(CInt(16777214 * Rnd() + 1))
+        clrRGB.RGB = CInt(16777214 * Rnd() + 1)
         RandomColor = clrRGB
     End Function
 
@@ -559,7 +559,7 @@ Friend Module basMakeSymbols
         Exit Function
 
 L0:
-        clrRGB.RGB = System.Convert.ToUInt32(0)
+        clrRGB.RGB = 0
         SetColor = clrRGB
     End Function
     Public Function MakeNewRamp() As IColorRamp

@@ -369,7 +369,6 @@ MyErrorHandler:
     Public Function ClipRaster(ByVal pRaster As IRaster, ByVal pClipEnvelop As IEnvelope) As IRaster
         Dim pRasGeomProc As IRasterGeometryProc3
         Dim pSaveAs As ISaveAs
-        Dim pRasBandCol As IRasterBandCollection
 
         pRasGeomProc = New RasterGeometryProc
         pRasGeomProc.Clip(pClipEnvelop, pRaster)
@@ -377,8 +376,7 @@ MyErrorHandler:
         pSaveAs = pRaster
         pSaveAs.SaveAs("C:\temp\cut.tif", Nothing, "TIFF")
 
-        pRasBandCol = pRaster
-        ClipRaster = pRasBandCol
+        ClipRaster = pRaster
         pRasGeomProc = Nothing
     End Function
 

@@ -10,7 +10,7 @@ Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
-Imports ESRI.ArcGIS.system
+Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.SystemUI
 Imports ESRI.ArcGIS.ArcMapUI
 
@@ -30,12 +30,12 @@ Module basTables
     Public Function CreateInMemoryWorkspace(ByVal sName As String) As IWorkspace
 
         Try
-            Dim enumName As ESRI.ArcGIS.esriSystem.IName
+            Dim wsName As ESRI.ArcGIS.esriSystem.IName
             Dim wsFactory As IWorkspaceFactory
             wsFactory = New InMemoryWorkspaceFactoryClass
-            enumName = wsFactory.Create("", sName, Nothing, 0)
+            wsName = wsFactory.Create("", sName, Nothing, 0)
 
-            CreateInMemoryWorkspace = enumName.Open
+            CreateInMemoryWorkspace = wsName.Open
         Catch ex As Exception
             CreateInMemoryWorkspace = Nothing
             Call GeneralError(c_sModuleFileName, "CreateInMemoryWorkspace", ex, ex.StackTrace)
@@ -94,7 +94,6 @@ ErrHnd:
     Public Function CreateInMemoryTable(Optional ByRef sWSname As String = "WSTemp", Optional ByRef sTableName As String = "TblTemp") As ITable
         On Error GoTo ErrHnd
 
-        Dim pInMemoryTable As ITable
         Dim pInMemoryTableWS As IFeatureWorkspace
         Dim pFieldsEdit As IFieldsEdit
         Dim pfield As IField
@@ -119,16 +118,14 @@ ErrHnd:
             .AddField(MakeField("TileZ", esriFieldType.esriFieldTypeInteger, 2))
         End With
 
-        pInMemoryTableWS = pInMemoryTableWS
         pObjClassID = New ESRI.ArcGIS.esriSystem.UID
         pObjClassID.Value = "{7A566981-C114-11D2-8A28-006097AFF44E}"
 
-        pInMemoryTable = _
+        CreateInMemoryTable = _
             pInMemoryTableWS.CreateTable(sTableName, _
                                     CType(pFieldsEdit, IFields), _
                                     pObjClassID, _
                                     Nothing, "")
-        CreateInMemoryTable = pInMemoryTable
         Exit Function
 ErrHnd:
         Call GeneralError(c_sModuleFileName, "CreateInMemoryTable", Err.GetException, Err.GetException.StackTrace)
@@ -192,7 +189,6 @@ ErrHnd:
     Public Function CreateInScratchTable()
         On Error GoTo ErrHnd
 
-        Dim pMyTable As ITable
         Dim pMyTableWS As IFeatureWorkspace
         Dim pFieldsEdit As IFieldsEdit
         Dim pfield As IField
@@ -216,17 +212,14 @@ ErrHnd:
             .AddField(MakeField("TileY", esriFieldType.esriFieldTypeInteger, 18))
         End With
 
-        pMyTableWS = pMyTableWS
         pObjClassID = New ESRI.ArcGIS.esriSystem.UID
         pObjClassID.Value = "{7A566981-C114-11D2-8A28-006097AFF44E}"
 
-        pMyTable = _
+        CreateInScratchTable = _
             pMyTableWS.CreateTable("myTable", _
                                     CType(pFieldsEdit, IFields), _
                                     pObjClassID, _
                                     Nothing, "")
-
-        CreateInScratchTable = pMyTable
         Exit Function
 ErrHnd:
         Call GeneralError(c_sModuleFileName, "CreateInScratchTable", Err.GetException, Err.GetException.StackTrace)
@@ -277,14 +270,14 @@ ErrHnd:
         sDirZ = TilesMeta2.DirOut & iZoom & "\"
         sExt = "." & TilesMeta2.FileExt
 
-        Dim Step1 = 1
+        Dim iStep = 1
         ' The tile types are compared case-sensitively against upper-case text, so TilesType must
         ' already be upper case. With Step -1 the inner loop runs only when ymin >= ymax.
-        If TilesMeta2.TilesType = "Google".ToUpper Or TilesMeta2.TilesType = "VirtualEarth".ToUpper Then Step1 = -1
+        If TilesMeta2.TilesType = "Google".ToUpper Or TilesMeta2.TilesType = "VirtualEarth".ToUpper Then iStep = -1
 
 
         For i As Integer = xmin To xmax
-            For j As Integer = ymin To ymax Step Step1
+            For j As Integer = ymin To ymax Step iStep
                 If TilesMeta2.TilesType = "Scanex".ToUpper Then
                     basTiles.XY2TLRB(i, j, iZoom, Res, TileRect)
                 ElseIf TilesMeta2.TilesType = "Google".ToUpper Then
@@ -362,8 +355,7 @@ ErrHnd:
                         End If
                     Else
                         ' Missing tiles keep the loop indices, not Yandex numbers.
-                        Dim _upEl As New UploadElement(sFullFileName, i, j, TileRect)
-                        UploadList.Add(_upEl)
+                        UploadList.Add(New UploadElement(sFullFileName, i, j, TileRect))
                     End If
                 End If
             Next j
@@ -540,7 +532,7 @@ ErrHnd:
 
             Dim fsStream As FileStream
             Dim FileInStream As StreamReader
-            Dim AssemblyName As String = MyAssembly.GetName.Name.ToString()
+            Dim AssemblyName As String = MyAssembly.GetName.Name
             Dim sr As Stream
 
             'Load the file to a stream
@@ -587,17 +579,14 @@ ErrHnd:
     ''' </summary>
     Public Function OpenRasterWorkspace(ByRef sDir As String, Optional ByVal bSilent As Boolean = False) As IRasterWorkspace3
         Dim pRWS As IRasterWorkspace3 = Nothing
-        Dim pRWS2 As IRasterWorkspace3
         Dim pWSF2 As IWorkspaceFactory2
         Try
             pWSF2 = New RasterWorkspaceFactoryClass
-            pRWS2 = pWSF2.OpenFromFile(sDir, 0)
-            pRWS = pRWS2
+            pRWS = pWSF2.OpenFromFile(sDir, 0)
         Catch ex As Exception
             If Not bSilent Then Call GeneralError(c_sModuleFileName, "OpenRasterWorkSpace", ex, ex.StackTrace)
         Finally
             pWSF2 = Nothing
-            pRWS2 = Nothing
         End Try
         OpenRasterWorkspace = pRWS
     End Function
