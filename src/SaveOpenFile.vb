@@ -14,7 +14,7 @@ Module SaveOpenFile
         Public hInstance As Integer
         Public strFilter As String
         Public strCustomFilter As String
-        Public intMaxCustFilert As Integer
+        Public intMaxCustFilter As Integer
         Public intFilterIndex As Integer
         Public strFile As String
         Public intMaxFile As Integer
@@ -28,7 +28,7 @@ Module SaveOpenFile
         Public strDefExt As String
         Public lngCustData As Integer
         Public lngfnHook As Integer
-        Public strTemlplateName As String
+        Public strTemplateName As String
     End Structure
 
     ' флаги для диалога открытия файла GetOpenFileName
@@ -165,7 +165,7 @@ Module SaveOpenFile
         OFN.strInitialDir = strInitDir
         OFN.hInstance = 0
         OFN.strCustomFilter = New String(Chr(0), 255)
-        OFN.intMaxCustFilert = 255
+        OFN.intMaxCustFilter = 255
         OFN.lngfnHook = 0
 
         If fOpenFile Then
