@@ -167,7 +167,7 @@ ErrorHandler:
         pAVEvents = pMap
         Dim sIniPath As String
         Dim sWarn1, sWarn2 As String
-        Dim bMetaTable() As clsMapMetaData
+        Dim aMetaTable() As clsMapMetaData
         Dim oXMLDoc As System.Xml.XmlDocument
         ' A map with no spatial reference or an "UNKNOWN" one gets projected system 102100 and the
         ' scale of zoom level 1.
@@ -193,14 +193,14 @@ ErrorHandler:
         End If
         If iUpdateIni = Keys.Shift Or iUpdateIni = Keys.Alt Then
             ' An empty array, so loadINI3 fills it from scratch.
-            ReDim bMetaTable(-1)
-            oXMLDoc = loadINI3(sIniPath, bMetaTable)
+            ReDim aMetaTable(-1)
+            oXMLDoc = loadINI3(sIniPath, aMetaTable)
             If Not oXMLDoc Is Nothing Then
                 sMsg = "TilesOnLine.ini будет полностью обновлен, будет создан новый набор слоев. Продолжить?"
                 If iUpdateIni = Keys.Alt AndAlso MsgBox(sMsg, vbYesNo) = vbYes Then
-                    ReDim bMetaTable(-1)
+                    ReDim aMetaTable(-1)
                 End If
-                UpdateINI(bMetaTable, oXMLDoc, sIniPath)
+                UpdateINI(aMetaTable, oXMLDoc, sIniPath)
             End If
         End If
 

@@ -187,7 +187,7 @@ ErrorHandler:
     On Error GoTo ErrorHandler
     Dim sUpdateYandexVersion As String = ""
     sMsg = ""
-    Dim iYandexVersion As String = ""
+    Dim sYandexVersion As String = ""
 
     Dim iYV = New clsYandexVersion
     If chkProxy.Checked Then
@@ -198,27 +198,27 @@ ErrorHandler:
       For Each md In MapMeta
         Select Case md.ID.ToUpper
           Case "YandexMap".ToUpper
-            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YMap, iYandexVersion) _
-            AndAlso Not md.ParamValue("V") = iYandexVersion Then
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YMap, sYandexVersion) _
+            AndAlso Not md.ParamValue("V") = sYandexVersion Then
               ' Yandex versions are written with the prefix "&amp;v=", while the Google ones use
               ' "v=" or "lyrs=". Keep each prefix as it is for its source.
-              md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
+              md.ParamUpdate("V", "&amp;v=", sYandexVersion, True)
               sUpdateYandexVersion = sUpdateYandexVersion & vbNewLine & _
-                "YandexMap = " & iYandexVersion
+                "YandexMap = " & sYandexVersion
             End If
           Case "YandexSat".ToUpper
-            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YSat, iYandexVersion) _
-            AndAlso Not md.ParamValue("V") = iYandexVersion Then
-              md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YSat, sYandexVersion) _
+            AndAlso Not md.ParamValue("V") = sYandexVersion Then
+              md.ParamUpdate("V", "&amp;v=", sYandexVersion, True)
               sUpdateYandexVersion = sUpdateYandexVersion & vbNewLine & _
-                "YandexSat = " & iYandexVersion
+                "YandexSat = " & sYandexVersion
             End If
           Case "YandexHybrid".ToUpper
-            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YHybrid, iYandexVersion) _
-            AndAlso Not md.ParamValue("V") = iYandexVersion Then
-              md.ParamUpdate("V", "&amp;v=", iYandexVersion, True)
+            If dYandexVersion.TryGetValue(clsEnumMapType.enMapType.YHybrid, sYandexVersion) _
+            AndAlso Not md.ParamValue("V") = sYandexVersion Then
+              md.ParamUpdate("V", "&amp;v=", sYandexVersion, True)
               sUpdateYandexVersion = sUpdateYandexVersion & vbNewLine & _
-                "YandexHybrid = " & iYandexVersion
+                "YandexHybrid = " & sYandexVersion
             End If
         End Select
       Next
