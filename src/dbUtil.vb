@@ -103,7 +103,7 @@ EH:
         On Error GoTo EH
 
         Dim fs As Scripting.FileSystemObject, sParentFolder As String, sChildFolder As String
-        Dim bIsCoverage As Boolean, pFDS As ESRI.ArcGIS.Geodatabase.IFeatureDataset
+        Dim pFDS As ESRI.ArcGIS.Geodatabase.IFeatureDataset
         Dim pFWS As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace
         Dim pWSF As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory
 
@@ -116,8 +116,7 @@ EH:
         ' A coverage is opened as a feature dataset named by the last path part inside an ArcInfo
         ' workspace at its parent. For example, "C:\data\roads" opens "roads" in "C:\data".
         pFDS = pFWS.OpenFeatureDataset(sChildFolder)
-        bIsCoverage = Not pFDS Is Nothing
-        IsCoverage = bIsCoverage
+        IsCoverage = Not pFDS Is Nothing
 
         Exit Function
 ' Any failure resumes onward, leaving pFDS Nothing, so the result is False.
@@ -130,7 +129,7 @@ EH:
 
         Dim pWSF As IWorkspaceFactory, pWS As IFeatureWorkspace
         Dim pGxCatalog As IGxCatalog, pGxDB As IGxDatabase
-        Dim fs As Scripting.FileSystemObject, hr As Integer
+        Dim fs As Scripting.FileSystemObject, iNumFound As Integer
 
         ' The open attempts go in this order: a shapefile folder, a personal geodatabase at the
         ' path, the same at its parent (a feature dataset inside an .mdb), then catalog lookups of
@@ -149,12 +148,12 @@ EH:
                     pGxCatalog = New GxCatalog
 
                     ' Guard against ArcCatalog's "leaf node" caching of contents
-                    pGxDB = pGxCatalog.GetObjectFromFullName(sConnect, hr)
+                    pGxDB = pGxCatalog.GetObjectFromFullName(sConnect, iNumFound)
                     ' If the catalog object is not a database, reading Workspace raises. Resume
                     ' Next then leaves pWS Nothing, which leads on to the parent lookup.
                     pWS = pGxDB.Workspace()
                     If pWS Is Nothing Then
-                        pGxDB = pGxCatalog.GetObjectFromFullName(fs.GetParentFolderName(sConnect), hr)
+                        pGxDB = pGxCatalog.GetObjectFromFullName(fs.GetParentFolderName(sConnect), iNumFound)
                         pWS = pGxDB.Workspace()
                     End If
                 End If
@@ -269,11 +268,9 @@ EH:
 
     Private Function GetLastBrowseLocation() As String
         Dim shell As Object
-        Dim LastBrowsePath As String
         On Error GoTo EH
         shell = CreateObject("WScript.Shell")
-        LastBrowsePath = shell.RegRead("HKEY_CURRENT_USER\Software\ESRI\ArcCatalog\Settings\LastBrowseLocation")
-        GetLastBrowseLocation = LastBrowsePath
+        GetLastBrowseLocation = shell.RegRead("HKEY_CURRENT_USER\Software\ESRI\ArcCatalog\Settings\LastBrowseLocation")
         Exit Function
 EH:
         ' The writeable temp location is returned when the setting cannot be read.
@@ -282,7 +279,7 @@ EH:
 
     Public Function DeleteFile(ByRef sDir As String, ByRef sName As String) As Boolean
         On Error GoTo EH
-        Dim iError As Integer, pFClass As IFeatureClass, pDataset As IDataset
+        Dim pFClass As IFeatureClass, pDataset As IDataset
         Dim pRasterDS As IRasterDataset, sError As String
         Dim pTin As ESRI.ArcGIS.Geodatabase.ITin
         Dim fs As Scripting.FileSystemObject
@@ -327,8 +324,7 @@ EH:
         Exit Function
 EH:
         ' Any error during a delete sets code 1 with the system message.
-        iError = 1
-        SetError(iError, Err.Description())
+        SetError(1, Err.Description())
         DeleteFile = False
     End Function
 
@@ -338,7 +334,7 @@ EH:
                                 ByRef sOutName As String, _
                                 ByRef bQueryOverwrite As Boolean) As Boolean
 
-        Dim fs As Object, iError As Integer, sError As String
+        Dim fs As Object, sError As String
         Dim uvMsgBoxResult As MsgBoxResult
 
         fs = CreateObject("Scripting.FileSystemObject")
@@ -361,15 +357,13 @@ EH:
                 Else
                     ' Code 2 marks that the user declined to overwrite. Code 1 covers the other
                     ' failures.
-                    iError = 2
-                    SetError(iError, "Specified output already exists.")
+                    SetError(2, "Specified output already exists.")
 
                     CanCreateFile = False
                     Exit Function
                 End If
             Else
-                iError = 1
-                SetError(iError, "Specified output already exists.")
+                SetError(1, "Specified output already exists.")
 
                 CanCreateFile = False
                 Exit Function
@@ -379,8 +373,7 @@ EH:
                 CanCreateFile = True
                 Exit Function
             Else
-                iError = 1
-                SetError(iError, "Specified output directory not found.")
+                SetError(1, "Specified output directory not found.")
 
                 CanCreateFile = False
                 Exit Function
@@ -400,7 +393,7 @@ EH:
                                             ByRef sOutName As String, _
                                             ByRef bWriteTemp As Boolean) As Boolean
 
-        Dim fs As Object, sName As String, iError As Integer, sError As String
+        Dim fs As Object, sName As String, sError As String
         ' Names containing "<TEMPORARY" in any case skip every check. sOutDir and sOutName are
         ' left as the caller passed them.
         If IsTempRasterName(sInString) Then
@@ -415,12 +408,10 @@ EH:
         ' Only the name part is limited to 13 characters. For example, "C:\out\elevation_grid1"
         ' has a 15-character name and is refused.
         If Len(sName) > 13 Then
-            iError = 1
-            SetError(iError, "The output grid name (excluding path) can't exceed 13 characters")
+            SetError(1, "The output grid name (excluding path) can't exceed 13 characters")
             ResolveOutputRasterName = False
         ElseIf InStr(sInString, " ") > 0 Then
-            iError = 1
-            SetError(iError, "The output grid name (including path) can't contain space characters")
+            SetError(1, "The output grid name (including path) can't contain space characters")
             ResolveOutputRasterName = False
         Else
             ResolveOutputRasterName = CanCreateFile(sInString, "Raster", sOutDir, sOutName, True)
@@ -504,7 +495,7 @@ EH:
                 bOK = CanCreateGDBFeatureClass(pFWS, sOutFCName, True)
 
             Case Else
-                SetError(CInt(1), "Unsupported output feature category")
+                SetError(1, "Unsupported output feature category")
                 ResolveOutputFeatureClassName = False
                 Exit Function
         End Select
@@ -550,22 +541,21 @@ EH:
         Dim pGeoDefEdit As IGeometryDefEdit, pField As IField
         Dim pFieldEdit As IFieldEdit
         Dim dArea As Double
-        Dim y1 As Double, x1 As Double, y0 As Double, x0 As Double
+        Dim yMin As Double, xMin As Double, yMax As Double, xMax As Double
 
         pFields = New Fields
         pFieldsEdit = pFields
 
         pField = New Field
         pFieldEdit = pField
-        pGeoDefEdit = New esri.arcgis.geodatabase.geometrydef
+        pGeoDefEdit = New ESRI.ArcGIS.Geodatabase.GeometryDef
 
         ' dGridSize is ByRef, so a computed default is written back into the caller's variable.
         If dGridSize <= 0 Then
             If pSpaRef.HasXYPrecision Then
-                ' GetDomain fills XMin, XMax, YMin, YMax, so x1 and y1 are the minimums here. For
-                ' example, a 0–10000 by 0–10000 domain gives √(100,000,000 / 100) = 1000.
-                pSpaRef.GetDomain(x1, x0, y1, y0)
-                dArea = (x0 - x1) * (y0 - y1)
+                ' For example, a 0–10000 by 0–10000 domain gives √(100,000,000 / 100) = 1000.
+                pSpaRef.GetDomain(xMin, xMax, yMin, yMax)
+                dArea = (xMax - xMin) * (yMax - yMin)
                 dGridSize = Math.Sqrt(dArea / 100)
             Else
                 ' A spatial reference without XY precision has no domain to measure, so a fixed
@@ -628,7 +618,7 @@ EH:
 
         'Create a raster object
         Dim sSubDir As String
-        Dim fs As Object, pWKSpaceF As IWorkspaceFactory, pWKSpaceN As IName, pRasterDS As IRasterDataset
+        Dim fs As Object, pWKSpaceF As IWorkspaceFactory, pWKSpaceN As IName
         Dim pRasterWKS As IRasterWorkspace2, pSpatRef As ISpatialReference, sLocalError As String
         Dim pProps As IPropertySet, pDataset As IDataset
 
@@ -663,9 +653,8 @@ EH:
         If Not (pDataset Is Nothing) Then pDataset.Delete()
 
         'create the new raster dataset
-        pRasterDS = pRasterWKS.CreateRasterDataset(sName, sType, pOrigin, nCols, nRows, nCellX, nCellY, nNumBands, eRSTPixelType, pSpatRef, bIsPermanent)
+        CreateRasterDS = pRasterWKS.CreateRasterDataset(sName, sType, pOrigin, nCols, nRows, nCellX, nCellY, nNumBands, eRSTPixelType, pSpatRef, bIsPermanent)
 
-        CreateRasterDS = pRasterDS
         Exit Function
 
 ' Every error resumes at the next statement, so a failed step gives Nothing or a partial result
@@ -678,7 +667,7 @@ EH:
                                             ByRef name As String, ByRef shapeType As esriGeometryType, _
                                             ByRef pDomain As ISpatialReference)
         On Error GoTo EH
-        Dim pFClass As IFeatureClass, pFieldsEdit As IFields, pOrigFields As IFields
+        Dim pOrigFields As IFields
         Dim pUID As UID, pFeat As IFeature
         Dim pFW As IFeatureWorkspace, sLocal As String
         Dim iError As Integer, sError As String
@@ -688,12 +677,10 @@ EH:
         pUID.Value = "esriGeoDatabase.Feature"
 
         pOrigFields = CreateBasicFields(shapeType, False, True, pDomain, 0)
-        pFieldsEdit = pOrigFields
 
-        pFClass = pFD.CreateFeatureClass(name, pFieldsEdit, _
+        CreateSDEFeatureClass = pFD.CreateFeatureClass(name, pOrigFields, _
             pUID, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
 
-        CreateSDEFeatureClass = pFClass
         Exit Function
 EH:
         Debug.Print("CreateSDEFeatureClass_ERR: " & Err.Description)
@@ -808,7 +795,7 @@ EH:
                                             ByRef hasZ As Boolean, _
                                             ByRef pDomain As ISpatialReference) As IFeatureClass
 
-        Dim pFields As IFields, pUID As UID, pFClass As IFeatureClass
+        Dim pFields As IFields, pUID As UID
 
         'the spatial index grid extent will be automatically calculated by the GDB.
         pFields = CreateBasicFields(shapeType, hasM, hasZ, pDomain, 0)
@@ -817,9 +804,8 @@ EH:
         pUID.Value = "esriGeoDatabase.Feature"
 
         'Create feature class in the Geodatabase
-        pFClass = pFDS.CreateFeatureClass(sFCName, pFields, pUID, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+        CreateAccessFeatureClass = pFDS.CreateFeatureClass(sFCName, pFields, pUID, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
 
-        CreateAccessFeatureClass = pFClass
     End Function
 
     Public Sub DeleteFeatureClass(ByRef pFClass As IFeatureClass)
@@ -831,7 +817,7 @@ EH:
     ' you can designate dGridSize to specify the shape file's grid size (default to 1000 or an acceptable scale factor)
     Public Function CreateShapefile(ByRef sDir As String, ByRef sName As String, ByRef shapeType As esriGeometryType, ByRef hasM As Boolean, ByRef hasZ As Boolean, ByRef pSR As ISpatialReference, Optional ByRef dGridSize As Double = 0) As IFeatureClass
         On Error GoTo EH
-        Dim pFClass As IFeatureClass, pDS1 As IDataset, pFC As IFeatureClass
+        Dim pDS As IDataset, pFC As IFeatureClass
         Dim pFields As IFields, pFD As IFeatureDataset, pWSF As IWorkspaceFactory
         Dim pFW As IFeatureWorkspace, pDomain As IEnvelope, pProps As IPropertySet
 
@@ -844,14 +830,13 @@ EH:
             ' An existing shapefile of the same name is deleted first, so this always overwrites.
             pFC = OpenShapeFile(sDir, sName)
             If Not pFC Is Nothing Then
-                pDS1 = pFC
-                pDS1.Delete()
+                pDS = pFC
+                pDS.Delete()
             End If
 
             pFields = CreateBasicFields(shapeType, hasM, hasZ, pSR, dGridSize)
 
-            pFClass = pFW.CreateFeatureClass(sName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
-            CreateShapefile = pFClass
+            CreateShapefile = pFW.CreateFeatureClass(sName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
         End If
         Exit Function
 EH:
@@ -888,35 +873,33 @@ EH:
     Public Function OpenShapefileWorkspace(ByRef sDir As String) As IWorkspace
         On Error GoTo EH
 
-        Dim pWorkspaceF As IWorkspaceFactory, pWS As IWorkspace
+        Dim pWorkspaceF As IWorkspaceFactory
         Dim pProps As IPropertySet
 
         pWorkspaceF = New ShapefileWorkspaceFactory
         pProps = New PropertySet
         pProps.SetProperty("DATABASE", sDir)
-        pWS = pWorkspaceF.Open(pProps, 0)
+        OpenShapefileWorkspace = pWorkspaceF.Open(pProps, 0)
 
-        OpenShapefileWorkspace = pWS
         Exit Function
 EH:
     End Function
 
-    Public Function OpenShapeFile(ByRef dir_Renamed As String, ByRef name As String) As IFeatureClass
-        Dim pWSF As IWorkspaceFactory, pWS As IFeatureWorkspace, pFeatClass As IFeatureClass, pShapeFClass As IFeatureClass
+    Public Function OpenShapeFile(ByRef sDir As String, ByRef name As String) As IFeatureClass
+        Dim pWSF As IWorkspaceFactory, pWS As IFeatureWorkspace, pShapeFClass As IFeatureClass
         Dim pProps As IPropertySet, bIsW As Boolean
 
         pWSF = New ShapefileWorkspaceFactory
         ' The workspace test comes before the error handler, so a folder that is not a shapefile
         ' workspace returns Nothing without raising.
-        bIsW = pWSF.IsWorkspace(dir_Renamed)
+        bIsW = pWSF.IsWorkspace(sDir)
         If bIsW Then
             On Error GoTo EH
             pProps = New PropertySet
-            pProps.SetProperty("DATABASE", dir_Renamed)
+            pProps.SetProperty("DATABASE", sDir)
             pWS = pWSF.Open(pProps, 0)
 
-            pFeatClass = pWS.OpenFeatureClass(name)
-            OpenShapeFile = pFeatClass
+            OpenShapeFile = pWS.OpenFeatureClass(name)
 
         End If
 ' Reached with no value set when the shapefile cannot be opened, so the result is Nothing.
@@ -925,7 +908,7 @@ EH:
 
     Public Function OpenCoverage(ByRef sDir As String, ByRef sName As String, ByRef sFCType As String) As ESRI.ArcGIS.Geodatabase.IFeatureClass
         Dim pWSF As ESRI.ArcGIS.Geodatabase.IWorkspaceFactory, pFWS As ESRI.ArcGIS.Geodatabase.IFeatureWorkspace
-        Dim pFDS As ESRI.ArcGIS.Geodatabase.IFeatureDataset, pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
+        Dim pFDS As ESRI.ArcGIS.Geodatabase.IFeatureDataset
         Dim pFCC As ESRI.ArcGIS.Geodatabase.IFeatureClassContainer, pProps As ESRI.ArcGIS.esriSystem.IPropertySet, bIsW As Boolean
 
         pWSF = New ArcInfoWorkspaceFactory
@@ -939,8 +922,7 @@ EH:
             pFDS = pFWS.OpenFeatureDataset(sName)
 
             pFCC = pFDS
-            pFClass = pFCC.ClassByName(sFCType)
-            OpenCoverage = pFClass
+            OpenCoverage = pFCC.ClassByName(sFCType)
         End If
         Exit Function
 
@@ -949,7 +931,7 @@ EH:
 
     'OpenAccessDatabase and CreateAccessDatabase function creates a personal Geodatabase or opens a personal
     Public Function CreateAccessDatabase(ByRef sDir As String, ByRef sDBName As String, ByRef bOverwrite As Boolean) As IWorkspace
-        Dim pWSF As IWorkspaceFactory, pWN As IName, pWS As IWorkspace, pProps As IPropertySet
+        Dim pWSF As IWorkspaceFactory, pWN As IName, pProps As IPropertySet
         Dim fs As Object
         ' Only the .mdb file is removed. sDBName is given without the extension.
         If bOverwrite Then
@@ -961,9 +943,8 @@ EH:
         pWSF = New AccessWorkspaceFactoryClass
         pProps = New PropertySet
         pWN = pWSF.Create(sDir, sDBName, pProps, 0)
-        pWS = pWN.Open()
+        CreateAccessDatabase = pWN.Open()
 
-        CreateAccessDatabase = pWS
     End Function
 
     Public Function CreateFeatureClassDS(ByRef pFDS As IFeatureDataset, _
@@ -973,7 +954,7 @@ EH:
                                          ByRef hasZ As Boolean, _
                                          Optional ByRef dGridSize As Double = 0) As IFeatureClass
 
-        Dim pFields As IFields, pUID As UID, pFClass As IFeatureClass
+        Dim pFields As IFields, pUID As UID
         Dim pGeoDS As IGeoDataset, pDomain As ISpatialReference
 
         pGeoDS = pFDS
@@ -987,9 +968,8 @@ EH:
         pUID.Value = "esriGeoDatabase.Feature"
 
         'Create feature class in the Geodatabase
-        pFClass = pFDS.CreateFeatureClass(sFCName, pFields, pUID, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
+        CreateFeatureClassDS = pFDS.CreateFeatureClass(sFCName, pFields, pUID, Nothing, esriFeatureType.esriFTSimple, "Shape", "")
 
-        CreateFeatureClassDS = pFClass
     End Function
 
     Public Function CreateFeatureClassWS(ByRef pFWS As IFeatureWorkspace, _
@@ -1000,14 +980,13 @@ EH:
                                          ByRef pSR As ISpatialReference, _
                                          Optional ByRef dGridSize As Double = 0) As IFeatureClass
 
-        Dim pFields As IFields, pFClass As IFeatureClass
+        Dim pFields As IFields
 
         'the spatial index grid extent will be automatically calculated by the GDB.
         pFields = CreateBasicFields(shapeType, hasM, hasZ, pSR, dGridSize)
 
-        pFClass = pFWS.CreateFeatureClass(sFCName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "DEFAULTS")
+        CreateFeatureClassWS = pFWS.CreateFeatureClass(sFCName, pFields, Nothing, Nothing, esriFeatureType.esriFTSimple, "Shape", "DEFAULTS")
 
-        CreateFeatureClassWS = pFClass
     End Function
 
     Public Function IsAccessDataset(ByRef sDBName As String, ByRef sDSName As String) As Boolean
@@ -1042,15 +1021,12 @@ EH:
 
     Public Function OpenAccessDatabase(ByRef sDBName As String) As IFeatureWorkspace
         Dim pWSF As IWorkspaceFactory
-        Dim pFWS As IFeatureWorkspace
         Dim pProps As IPropertySet
 
         pWSF = New AccessWorkspaceFactoryClass
         pProps = New PropertySet
         pProps.SetProperty("DATABASE", sDBName)
-        pFWS = pWSF.Open(pProps, 0)
-
-        OpenAccessDatabase = pFWS
+        OpenAccessDatabase = pWSF.Open(pProps, 0)
 
     End Function
 
@@ -1066,14 +1042,14 @@ EH:
     End Function
 
     Public Function GetConnectionsFolder() As String
-        Dim pGxCatalog As IGxCatalog, iError As Integer
+        Dim pGxCatalog As IGxCatalog, iNumFound As Integer
         Dim pGxRDbFolder As IGxRemoteDatabaseFolder
 
 
         On Error GoTo EH
 
         pGxCatalog = New GxCatalog
-        pGxRDbFolder = pGxCatalog.GetObjectFromFullName("Database Connections", iError)
+        pGxRDbFolder = pGxCatalog.GetObjectFromFullName("Database Connections", iNumFound)
         GetConnectionsFolder = pGxRDbFolder.Path
         Exit Function
 EH:
@@ -1103,12 +1079,12 @@ EH:
         On Error GoTo EH
 
         Dim pGxCatalog As IGxCatalog
-        Dim pGxDB As IGxDatabase, hr As Integer
+        Dim pGxDB As IGxDatabase, iNumFound As Integer
 
         pGxCatalog = New GxCatalog
         ' sConnect is a path the catalog can resolve, such as a connection file. Any failure
         ' returns Nothing.
-        pGxDB = pGxCatalog.GetObjectFromFullName(sConnect, hr)
+        pGxDB = pGxCatalog.GetObjectFromFullName(sConnect, iNumFound)
         OpenSDEWorkspaceWithConnection = pGxDB.Workspace()
         Exit Function
 EH:
@@ -1116,20 +1092,19 @@ EH:
 
     Public Function OpenSDEWorkspace(ByRef server As String, ByRef instance As String, ByRef Username As String, ByRef Password As String) As IFeatureWorkspace
 
-        Dim pWSF As IWorkspaceFactory, pWS As IPropertySet, pWorkspace As IWorkspace
+        Dim pWSF As IWorkspaceFactory, pProps As IPropertySet
 
         pWSF = New SdeWorkspaceFactoryClass()
-        pWS = New PropertySet
+        pProps = New PropertySet
 
-        With pWS
+        With pProps
             .SetProperty("Server", server)
             .SetProperty("Instance", instance)
             .SetProperty("User", Username)
             .SetProperty("Password", Password)
         End With
         ' There is no error handler, so a failed connection raises to the caller.
-        pWorkspace = pWSF.Open(pWS, 0)
-        OpenSDEWorkspace = pWorkspace
+        OpenSDEWorkspace = pWSF.Open(pProps, 0)
     End Function
 
     ' NOTE :: IMPORTANT, if you want to fill a data using this module, YOU ARE REQUIRED
@@ -1164,17 +1139,17 @@ CantCreateFeature:
                              ByRef pFCls As ESRI.ArcGIS.Geodatabase.IFeatureClass)
 
         Dim dx As Double, dy As Double
-        Dim pTransform3D As ESRI.ArcGIS.Geometry.ITransform3D, x1 As Double, x0 As Double, y1 As Double, y0 As Double
+        Dim pTransform3D As ESRI.ArcGIS.Geometry.ITransform3D, xMin As Double, xMax As Double, yMin As Double, yMax As Double
         Dim pSR As ESRI.ArcGIS.Geometry.ISpatialReference, pGeoDS As ESRI.ArcGIS.Geodatabase.IGeoDataset
 
         pGeoDS = pFCls
         pSR = pGeoDS.SpatialReference
-        pSR.GetDomain(x1, x0, y1, y0)
+        pSR.GetDomain(xMin, xMax, yMin, yMax)
 
         ' The geometry is shifted by the domain's centre point, not placed at it. For example, a
         ' 0–2000 by 0–1000 domain moves it by (1000, 500). Z is unchanged.
-        dx = (x1 + x0) / 2
-        dy = (y1 + y0) / 2
+        dx = (xMin + xMax) / 2
+        dy = (yMin + yMax) / 2
         pTransform3D = pGeom
         pTransform3D.Move3D(dx, dy, 0)
     End Sub
@@ -1306,7 +1281,7 @@ EH:
     End Function
 
     Public Function CanCreateGDBFeatureClass(ByRef pWS As IFeatureWorkspace, ByRef sName As String, ByRef bQueryOverwrite As Boolean) As Boolean
-        Dim pFC As IFeatureClass, iErr As Integer, uMsg As MsgBoxResult, sVar As String
+        Dim pFC As IFeatureClass, uMsg As MsgBoxResult, sVar As String
         Dim pDS As IDataset
         On Error GoTo EH
         ' sVar records which step was running when an error jumps to EH. An error while still
@@ -1324,13 +1299,11 @@ EH:
                     pDS.Delete()
                     CanCreateGDBFeatureClass = True
                 Else
-                    iErr = 2
-                    SetError(iErr, "Specified output already exists.")
+                    SetError(2, "Specified output already exists.")
                     CanCreateGDBFeatureClass = False
                 End If
             Else
-                iErr = 1
-                SetError(iErr, "Specified output already exists.")
+                SetError(1, "Specified output already exists.")
                 CanCreateGDBFeatureClass = False
             End If
         Else
@@ -1342,8 +1315,7 @@ EH:
         ' not a failure. A missing workspace is one.
         If sVar = "OPEN" And Not pWS Is Nothing Then CanCreateGDBFeatureClass = True : Exit Function
 
-        iErr = 1
-        SetError(iErr, Err.Description())
+        SetError(1, Err.Description())
 
         CanCreateGDBFeatureClass = False
     End Function
@@ -1389,36 +1361,32 @@ EH:
                                       ByRef pSR As ISpatialReference2, _
                                       ByRef bPerm As Boolean) As IRasterDataset
 
-        Dim pWSF As IWorkspaceFactory, pWS As IWorkspace, pRasterWKSName As IRasterWorkspace2, nNumBands As Integer
-        Dim pRasterDS As IRasterDataset
+        Dim pWSF As IWorkspaceFactory, pWS As IWorkspace, pRasterWKS As IRasterWorkspace2, nNumBands As Integer
 
         pWSF = New RasterWorkspaceFactory
         pWS = pWSF.OpenFromFile(sDir, 0)
-        pRasterWKSName = pWS
+        pRasterWKS = pWS
         ' Always a single band. An existing dataset of the same name is not removed first.
         nNumBands = 1
-        pRasterDS = pRasterWKSName.CreateRasterDataset(sName, sFormat, pOrigin, nCol, nRow, cellsizeX, cellsizeY, nNumBands, ePixelType, pSR, bPerm)
-        CreateRasterSurf = pRasterDS
+        CreateRasterSurf = pRasterWKS.CreateRasterDataset(sName, sFormat, pOrigin, nCol, nRow, cellsizeX, cellsizeY, nNumBands, ePixelType, pSR, bPerm)
     End Function
 
     Public Function GetRawPixels(ByRef pRDS As IRasterDataset, ByRef band As Integer) As IRawPixels
         ' Downcast to get the band collection interface
 
-        Dim pRasterBandCollection As IRasterBandCollection, pRasterBand As IRasterBand, pRawPixels As IRawPixels
+        Dim pRasterBandCollection As IRasterBandCollection, pRasterBand As IRasterBand
 
         pRasterBandCollection = pRDS
         ' band goes straight to Item. Elsewhere in this module Item(0) is the first band.
         pRasterBand = pRasterBandCollection.Item(band)
-        pRawPixels = pRasterBand
-        GetRawPixels = pRawPixels
+        GetRawPixels = pRasterBand
     End Function
 
     Public Function GetRasterWorkspace(ByRef sWKSName As String) As IRasterWorkspace
-        Dim pWSF As IWorkspaceFactory, pRasterWKSName As IRasterWorkspace
+        Dim pWSF As IWorkspaceFactory
 
         pWSF = New RasterWorkspaceFactory
-        pRasterWKSName = pWSF.OpenFromFile(sWKSName, 0)
-        GetRasterWorkspace = pRasterWKSName
+        GetRasterWorkspace = pWSF.OpenFromFile(sWKSName, 0)
     End Function
 
     Public Function GetRasterDataset(ByRef sDir As String, ByRef sName As String) As IRasterDataset
@@ -1496,7 +1464,6 @@ EH:
         Dim pRasterBandCollection As ESRI.ArcGIS.DataSourcesRaster.IRasterBandCollection
         Dim pRasterBand As ESRI.ArcGIS.DataSourcesRaster.IRasterBand
         Dim pRawPixels As ESRI.ArcGIS.DataSourcesRaster.IRawPixels
-        Dim lVarTemp As Object
         Dim pPT As ESRI.ArcGIS.Geodatabase.IPnt
         Dim pOrigPT As ESRI.ArcGIS.Geodatabase.IPnt, dX As Double, dY As Double
         Dim pPixelBlock As ESRI.ArcGIS.Geodatabase.IPixelBlock
@@ -1534,9 +1501,7 @@ EH:
         pRawPixels.Read(pOrigPT, pPixelBlock)
 
         ' Plane 0 of a block made from one band's raw pixels.
-        lVarTemp = pPixelBlock.SafeArray(0)
-
-        ReadRasterPixelsSafeArray = lVarTemp
+        ReadRasterPixelsSafeArray = pPixelBlock.SafeArray(0)
 
         Exit Function
 ' On error the result is Nothing, and the caller is left to detect it.
@@ -1626,13 +1591,13 @@ EH:
         If Not pTargetSR Is Nothing Then pEnvelop.Project(pTargetSR)
 
         If IsNothing(lngNumfeat) Then lngNumfeat = InFC.FeatureCount(Nothing)
-        dExtentX = pEnvelop.Height
-        dExtentY = pEnvelop.Width
+        dExtentY = pEnvelop.Height
+        dExtentX = pEnvelop.Width
 
         ' This is the side of the square each point would have if spread evenly over the extent.
         ' For example, a 1000 × 1000 extent with 100 points gives √10000 = 100. Within this file
         ' it is only called with a count above zero.
-        CalcDefaultIndexGridPoint = Math.Sqrt(dExtentX * dExtentY / lngNumfeat)
+        CalcDefaultIndexGridPoint = Math.Sqrt(dExtentY * dExtentX / lngNumfeat)
 
     End Function
 
@@ -1687,7 +1652,7 @@ EH:
                 Next k
                 sSearch = Mid(sSearch, 1, Len(sSearch) - 1) & ")"
 
-                pQF = New esri.arcgis.geodatabase.queryfilter
+                pQF = New ESRI.ArcGIS.Geodatabase.QueryFilter
                 pQF.WhereClause = sSearch
                 If Not pTargetSR Is Nothing Then pQF.OutputSpatialReference(InFC.ShapeFieldName) = pTargetSR
 
