@@ -47,7 +47,7 @@ Partial Friend Class frmTilesOnLine
 
     End Sub
 
-    Private Sub DisplayTransformEvents_VisibleBoundsUpdated(ByVal sender As ESRI.ArcGIS.Display.IDisplayTransformation, ByVal sizeChanged_Renamed As Boolean) Handles DisplayTransformEvents.VisibleBoundsUpdated
+    Private Sub DisplayTransformEvents_VisibleBoundsUpdated(ByVal sender As ESRI.ArcGIS.Display.IDisplayTransformation, ByVal sizeChanged As Boolean) Handles DisplayTransformEvents.VisibleBoundsUpdated
         Dim i As Short
         Dim pLayer As ESRI.ArcGIS.Carto.IRasterCatalogLayer
         Dim z, z_2 As Short
